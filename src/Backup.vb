@@ -575,7 +575,7 @@ Public Class Backup
                         Try
                             TempPat.GeneratePatientFile(sTargetPatientFile, bSex, sSenderLastName, sSenderFirstName, sExternalSenderID, sComment1, sComment2, sComment3, sComment4, sComment5, dSenderDateOfBirth, FileFlagTarget, iExamFlags)
                         Catch ex As Exception
-                            ExceptionMessage(ex, "ExportToPathBackup. GeneratePatientFile failed. >" & sSenderLastName & ", " & sSenderFirstName, True)
+                            PatientDataManagement.ExceptionMessage(ex, "ExportToPathBackup. GeneratePatientFile failed. >" & sSenderLastName & ", " & sSenderFirstName, True)
                         End Try
                     End If
                     ' The merge also runs when the target already existed and matched. Bitmaps are
@@ -585,7 +585,7 @@ Public Class Backup
                                              sFilePathTempBMP, Nothing, CheckBox_IncludeCCD.Checked, False, False, False,
                                              "", False, False, TempPat.MergePatAuditLogMode.Backup)
                     Catch ex As Exception
-                        ExceptionMessage(ex, "ExportToPathBackup. MergePatFile failed. >" & sSenderPatientFile & "<, >" & sTargetPatientFile & "<", True)
+                        PatientDataManagement.ExceptionMessage(ex, "ExportToPathBackup. MergePatFile failed. >" & sSenderPatientFile & "<, >" & sTargetPatientFile & "<", True)
                     End Try
 
                     ' Archive Attribute löschen

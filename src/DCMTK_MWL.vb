@@ -36,7 +36,7 @@ Public Class DCMTK_MWL
 
         Me.Text = "Modality Worklist"
 
-        Me.Icon = myIcon
+        Me.Icon = PatientDataManagement.myIcon
 
         If boolTableExists = False Then
 
@@ -714,7 +714,7 @@ Public Class DCMTK_MWL
 
         Catch ex As Exception
 
-            ExceptionMessage(ex, "DCMTK_MWL.ToUnicode failed: >" & sDICOMEncodingString & "<", False)
+            PatientDataManagement.ExceptionMessage(ex, "DCMTK_MWL.ToUnicode failed: >" & sDICOMEncodingString & "<", False)
 
             ToUnicode = False
 

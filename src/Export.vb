@@ -366,7 +366,7 @@ Public Class Export
         Dim fiFile As FileInfo,
             dir As DirectoryInfo
 
-        sProgramPath = sTempPath
+        sProgramPath = PatientDataManagement.sTempPath
         sExportFile = ""
         boolExportError = False
         ' Check for existing target path
@@ -511,7 +511,7 @@ Public Class Export
             Try
                 binwriter.Write(bytebuffer)
             Catch ex As Exception
-                ExceptionMessage(ex, "ExportToU12: " & sExportFile & ". Write Error", True)
+                PatientDataManagement.ExceptionMessage(ex, "ExportToU12: " & sExportFile & ". Write Error", True)
                 boolExportError = True
             End Try
             brSource.Close()
@@ -551,7 +551,7 @@ Public Class Export
                     Loop
 
                 Catch ex As Exception
-                    ExceptionMessage(ex, "ExportToU12: " & sExportFile & ". Write BMP Error", True)
+                    PatientDataManagement.ExceptionMessage(ex, "ExportToU12: " & sExportFile & ". Write BMP Error", True)
                     boolExportError = True
                 End Try
                 brSource.Close()
@@ -633,7 +633,7 @@ Public Class Export
 
         Dim sProgramPath As String
 
-        sProgramPath = sTempPath
+        sProgramPath = PatientDataManagement.sTempPath
 
         ' First empty temp path
         If Directory.Exists(sProgramPath & "\TOPO.DAT") Then
@@ -749,7 +749,7 @@ Public Class Export
             Try
                 binwriter.Write(bytebuffer)
             Catch ex As Exception
-                ExceptionMessage(ex, "NoWin ExportToU12: " & sU12file & ". Write Error", False)
+                PatientDataManagement.ExceptionMessage(ex, "NoWin ExportToU12: " & sU12file & ". Write Error", False)
                 boolExportError = True
             End Try
 
@@ -774,7 +774,7 @@ Public Class Export
                 Try
                     binwriter.Write(bytebuffer)
                 Catch ex As Exception
-                    ExceptionMessage(ex, "NoWin ExportToU12: " & sU12file & ". Write BMP Error", False)
+                    PatientDataManagement.ExceptionMessage(ex, "NoWin ExportToU12: " & sU12file & ". Write BMP Error", False)
                     boolExportError = True
                 End Try
 
@@ -1087,7 +1087,7 @@ Public Class Export
                             TempPat.MergePatFile(sBMPSourceFilePath, sTargetFile, GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, sBMPTargetPath, arindexExams, CheckBox_IncludeBitmaps.Checked, False, False, False, "", boolArnoNym, boolKeepExistingFileVersion, TempPat.MergePatAuditLogMode.Export)
 
                         Catch ex As Exception
-                            ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (1)", True)
+                            PatientDataManagement.ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (1)", True)
                             boolExportError = True
                         End Try
 
@@ -1153,7 +1153,7 @@ Public Class Export
                             TempPat.MergePatFile(sBMPSourceFilePath, sTargetFile, GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, sBMPTargetPath, arindexExams, CheckBox_IncludeBitmaps.Checked, False, False, False, "", boolArnoNym, boolKeepExistingFileVersion, TempPat.MergePatAuditLogMode.Export)
 
                         Catch ex As Exception
-                            ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (2)", True)
+                            PatientDataManagement.ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (2)", True)
                             boolExportError = True
                         End Try
 
@@ -1203,7 +1203,7 @@ Public Class Export
                                 TempPat.MergePatFile(sBMPSourceFilePath, sTargetFile, GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, sBMPTargetPath, Nothing, CheckBox_IncludeBitmaps.Checked, False, False, False, "", boolArnoNym, boolKeepExistingFileVersion, TempPat.MergePatAuditLogMode.Export)
 
                             Catch ex As Exception
-                                ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (3)", True)
+                                PatientDataManagement.ExceptionMessage(ex, "MergePatFile failed. Source: >" & sBMPSourceFilePath & ">, Target: >" & sTargetFile & "<. (3)", True)
                                 boolExportError = True
                             End Try
 
@@ -1312,7 +1312,7 @@ Public Class Export
                     ' Waits for each device program in turn. The dialog does not respond until the
                     ' program exits.
                     oHBM10.WaitForExit()
-                    LogInfoMessage("ExportGDT Delete : >" & sGDTStorePath & "<")
+                    PatientDataManagement.LogInfoMessage("ExportGDT Delete : >" & sGDTStorePath & "<")
                     If File.Exists(sGDTStorePath) Then
                         File.Delete(sGDTStorePath)
                     End If
@@ -1382,7 +1382,7 @@ Public Class Export
                 oHBM10.Start()
 
                 oHBM10.WaitForExit()
-                LogInfoMessage("ExportPDIF Delete : >" & sPDIFStorePath & "<")
+                PatientDataManagement.LogInfoMessage("ExportPDIF Delete : >" & sPDIFStorePath & "<")
                 If File.Exists(sPDIFStorePath) Then
                     File.Delete(sPDIFStorePath)
                 End If
@@ -1433,7 +1433,7 @@ Public Class Export
             msgAttach.Dispose()
 
         Catch eEx As Exception
-            ExceptionMessage(eEx, "SMTPSendEmail failed.", True)
+            PatientDataManagement.ExceptionMessage(eEx, "SMTPSendEmail failed.", True)
             bReturnTrue = True
         End Try
 
@@ -1453,9 +1453,9 @@ Public Class Export
 
         Dim oMAPI As New Process()
 
-        sEmailBodyFile = sExePath & "\~tmpbody.txt"
-        sEmailCfg = sExePath & "\~tmpcfg.ini"
-        sEmailExe = sExePath & "\ocu32ext.exe"
+        sEmailBodyFile = PatientDataManagement.sExePath & "\~tmpbody.txt"
+        sEmailCfg = PatientDataManagement.sExePath & "\~tmpcfg.ini"
+        sEmailExe = PatientDataManagement.sExePath & "\ocu32ext.exe"
 
         ' Without the helper, nothing is sent and no message is shown.
         If File.Exists(sEmailExe) = False Then Exit Sub
@@ -1741,7 +1741,7 @@ Public Class Export
                         File.Delete(sPath & "wrt_chk.txt")
 
                     Catch ex As Exception
-                        ExceptionMessage(ex, "Out of memory. >", False)
+                        PatientDataManagement.ExceptionMessage(ex, "Out of memory. >", False)
                         kByteDriveFree = 0
                     End Try
                 End If
@@ -1784,7 +1784,7 @@ Public Class Export
 
             ' Mail always uses a generated, non-anonymized U12 in sTempPath with a four-digit
             ' year.
-            sEMailFile = ExportToU12(sTempPath, True, False, False)
+            sEMailFile = ExportToU12(PatientDataManagement.sTempPath, True, False, False)
             ' The last three characters "U12" are replaced by "ZIP".
             sEMailFileZIP = Strings.Left(sEMailFile, Len(sEMailFile) - 3) & "ZIP"
 
@@ -1816,7 +1816,7 @@ Public Class Export
                     File.Delete(sEMailFileZIP)
                 End If
             Catch ex As Exception
-                ExceptionMessage(ex, "Failed deleting file >" & sEMailFileZIP & "<", True)
+                PatientDataManagement.ExceptionMessage(ex, "Failed deleting file >" & sEMailFileZIP & "<", True)
             End Try
 
 
@@ -2444,7 +2444,7 @@ Public Class Export
                     iTmp = bBuffer(50) - 1
                     dtDOB = dtDOB.AddDays(iTmp)
                 Catch ex As Exception
-                    ExceptionMessage(ex, "Failed converting date.", True)
+                    PatientDataManagement.ExceptionMessage(ex, "Failed converting date.", True)
                 End Try
 
                 ' Bytes 3-4 are kept in iCodePage. Later, on a name and birth date match, this
@@ -3141,7 +3141,7 @@ Weiter:
                 SerialPort_Export.Read(retbuff, 0, 1)
                 iret = False
             Catch ex As Exception
-                ExceptionMessage(ex, "HHU_Transbyte Readerror", False)
+                PatientDataManagement.ExceptionMessage(ex, "HHU_Transbyte Readerror", False)
                 iret = True
             End Try
 
@@ -3246,7 +3246,7 @@ Weiter:
             Loop While bLastByte <> &HA5
 
         Catch ex As Exception
-            ExceptionMessage(ex, "HHU_SyncPCTrans failed", False)
+            PatientDataManagement.ExceptionMessage(ex, "HHU_SyncPCTrans failed", False)
             bError = True
         End Try
 

@@ -173,7 +173,7 @@ Partial Public Class Import
                 DataGridView_Examinations.Sort(DataGridView_Examinations.Columns.Item(GLB_Settings.sExamSortColumn), System.ComponentModel.ListSortDirection.Descending)
             End If
         Catch ex As Exception
-            ExceptionMessage(ex, "Import order date failed.", False)
+            PatientDataManagement.ExceptionMessage(ex, "Import order date failed.", False)
         End Try
 
         ' Indexes 0 to 8 cover Index through Correction. DeviceID at index 9 is left out and
@@ -300,7 +300,7 @@ Partial Public Class Import
                 DataGridView_PatientList.Sort(DataGridView_PatientList.Columns.Item(GLB_Settings.sPatientSortColumn), System.ComponentModel.ListSortDirection.Descending)
             End If
         Catch ex As Exception
-            ExceptionMessage(ex, "Import order lastname failed.", False)
+            PatientDataManagement.ExceptionMessage(ex, "Import order lastname failed.", False)
         End Try
 
         ' Indexes 1 to 10 are LastName through Comment5. InternalID, FileName and Index keep the
@@ -365,10 +365,10 @@ Partial Public Class Import
             Case 3
                 ' The archive is unpacked into sTempPath here, which needs the Xceed license key
                 ' set above.
-                DecompressU12(sTempPath, sAutoImportU12file, intIndex, True)
+                DecompressU12(PatientDataManagement.sTempPath, sAutoImportU12file, intIndex, True)
                 Label_Path.Text = Language.T(1751, "Folder:")
                 RadioButton_Folder.Checked = True
-                TextBox_Path.Text = sTempPath
+                TextBox_Path.Text = PatientDataManagement.sTempPath
                 ShowPathContent(sAutoImportFolder)
 
 
@@ -434,9 +434,9 @@ Partial Public Class Import
 
         ' Bytes 0 and 1 are the same header that USB_DisableTimerIrq sends. Byte 2 is the command,
         ' and bytes 3 and 4 are filled for each patient below, so each delete sends five bytes.
-        Marshal.WriteByte(pWriteBuffer, 0, &H10)    ' Antwort vorbereiten
-        Marshal.WriteByte(pWriteBuffer, 1, &H50)
-        Marshal.WriteByte(pWriteBuffer, 2, &H8) 'sende "Lösche Patienten"
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 0, &H10)    ' Antwort vorbereiten
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 1, &H50)
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 2, &H8) 'sende "Lösche Patienten"
 
         ToolStripStatusLabel_Import.Text = Language.T(3916, "Deleting patient data (USB)")
         ' With no rows selected the loop does nothing, but the closing command is still sent and
@@ -453,9 +453,9 @@ Partial Public Class Import
 
             ' The file number goes out high byte first: 258 gives 1 in byte 3 and 2 in byte 4.
             bytData = intFilenr \ 256
-            Marshal.WriteByte(pWriteBuffer, 3, bytData)
+            Marshal.WriteByte(MyUSBIO.pWriteBuffer, 3, bytData)
             bytData = intFilenr And 255
-            Marshal.WriteByte(pWriteBuffer, 4, bytData)
+            Marshal.WriteByte(MyUSBIO.pWriteBuffer, 4, bytData)
             ' Filenr
 
             MyUSBIO.Write(5)
@@ -464,7 +464,7 @@ Partial Public Class Import
         Next
 
         'USB-Interrupt für Timer abschalten
-        Marshal.WriteByte(pWriteBuffer, 2, &H7)
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 2, &H7)
         ' Only three bytes go out here, so the file number left in bytes 3 and 4 from the last
         ' patient is not part of this command.
         MyUSBIO.Write(3)
@@ -481,9 +481,9 @@ Partial Public Class Import
     ''' </summary>
     Private Sub USB_DisableTimerIrq()
 
-        Marshal.WriteByte(pWriteBuffer, 0, &H10)    ' Antwort vorbereiten
-        Marshal.WriteByte(pWriteBuffer, 1, &H50)
-        Marshal.WriteByte(pWriteBuffer, 2, &H30)
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 0, &H10)    ' Antwort vorbereiten
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 1, &H50)
+        Marshal.WriteByte(MyUSBIO.pWriteBuffer, 2, &H30)
 
         MyUSBIO.Write(3)
     End Sub

@@ -200,7 +200,7 @@ Partial Public Class Import
                                     dDOB = Date.Parse(sDOB)
                                     bCounter += 1
                                 Catch ex As Exception
-                                    ExceptionMessage(ex, "BuildPatFilesFromCSV DOB failed. >" & sDOB & "<", False)
+                                    PatientDataManagement.ExceptionMessage(ex, "BuildPatFilesFromCSV DOB failed. >" & sDOB & "<", False)
                                 End Try
                             Case (iCol_PatId)
                                 sPatId = sElement
@@ -680,7 +680,7 @@ Partial Public Class Import
                 Next iFolderIndex
             End If
         Catch ex As Exception
-            ExceptionMessage(ex, "SeekFiles failed.", False)
+            PatientDataManagement.ExceptionMessage(ex, "SeekFiles failed.", False)
         End Try
     End Sub
 
@@ -731,9 +731,9 @@ Partial Public Class Import
                         Dim iFiles As Integer
                         ' Each archive is decompressed, commented, shown and imported before the
                         ' next one starts; if decompression fails, that archive is skipped.
-                        If DecompressU12(sTempPath, sName, iFiles, True) Then
-                            InsertComment(sTempPath, sTempName, iComment)
-                            ShowPathContent(sTempPath)
+                        If DecompressU12(PatientDataManagement.sTempPath, sName, iFiles, True) Then
+                            InsertComment(PatientDataManagement.sTempPath, sTempName, iComment)
+                            ShowPathContent(PatientDataManagement.sTempPath)
                             DoImport()
                         End If
                     End If

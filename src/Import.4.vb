@@ -56,8 +56,8 @@ Partial Public Class Import
                             Dim iCount As Integer
                             For Each sTemp In sU12fileNames
                                 TextBox_Path.Text = TextBox_Path.Text + sTemp
-                                If DecompressU12(sTempPath, sTemp, iCount, True) Then
-                                    ShowPathContent(sTempPath)
+                                If DecompressU12(PatientDataManagement.sTempPath, sTemp, iCount, True) Then
+                                    ShowPathContent(PatientDataManagement.sTempPath)
                                     DoImport()
                                 End If
                             Next
@@ -79,7 +79,7 @@ Partial Public Class Import
                             ' Only the first selected file is decompressed with True as the last
                             ' argument. A ZIP with several U12 files triggers the notice that only
                             ' the first one is imported.
-                            If Not DecompressU12(sTempPath, sTemp, iCount, True) Then
+                            If Not DecompressU12(PatientDataManagement.sTempPath, sTemp, iCount, True) Then
                                 bAllCompressOK = False
                             Else
                                 If (iCount > 1) Then
@@ -87,12 +87,12 @@ Partial Public Class Import
                                 End If
                             End If
                         Else
-                            bAllCompressOK = DecompressU12(sTempPath, sTemp, iCount, False)
+                            bAllCompressOK = DecompressU12(PatientDataManagement.sTempPath, sTemp, iCount, False)
                         End If
                     Next
                     ' The patient list is shown only if every decompression succeeded.
                     If bAllCompressOK Then
-                        ShowPathContent(sTempPath)
+                        ShowPathContent(PatientDataManagement.sTempPath)
                     End If
                 End If
             End If
@@ -180,7 +180,7 @@ Partial Public Class Import
             TextBox_HHU.SelectionLength = 0
             Application.DoEvents()
 
-            ImportHandbedientteil(sTempPath)
+            ImportHandbedientteil(PatientDataManagement.sTempPath)
 
             RadioButton_Folder.Enabled = True
             RadioButton_U12.Enabled = True
@@ -406,7 +406,7 @@ Partial Public Class Import
             bMergeSelectedExams = True
         End If
         If RadioButton_U12.Checked = True Then
-            sBackupPath = sTempPath
+            sBackupPath = PatientDataManagement.sTempPath
             If Microsoft.VisualBasic.Right(sBackupPath.ToUpper, 8) <> "TOPO.DAT" Then
                 sBackupPath = sBackupPath + "\topo.dat"
             End If
@@ -414,7 +414,7 @@ Partial Public Class Import
             bMergeSelectedExams = True
         End If
         If RadioButton_Unit.Checked = True Then
-            sBackupPath = sTempPath
+            sBackupPath = PatientDataManagement.sTempPath
             If Microsoft.VisualBasic.Right(sBackupPath.ToUpper, 8) <> "TOPO.DAT" Then
                 sBackupPath = sBackupPath + "\topo.dat"
             End If

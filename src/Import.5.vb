@@ -73,7 +73,7 @@ Partial Public Class Import
             boolOnlyInsert = True
         End If
         If RadioButton_U12.Checked = True Then
-            sPath = sTempPath
+            sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
                 sPath &= "\topo.dat"
             End If
@@ -82,7 +82,7 @@ Partial Public Class Import
         End If
         ' A unit without a USB device ID uses the temp path, just like U12.
         If RadioButton_Unit.Checked = True AndAlso cUSBDeviceID <= 0 Then
-            sPath = sTempPath
+            sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
                 sPath &= "\topo.dat"
             End If
@@ -97,7 +97,7 @@ Partial Public Class Import
         ' DoEvents. iExamIndex 0 merges whole files, and IgnoreID drops the external ID from
         ' matching.
         If RadioButton_Unit.Checked = True AndAlso cUSBDeviceID > 0 Then
-            sPath = sTempPath
+            sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
                 sPath &= "\topo.dat"
             End If
@@ -343,7 +343,7 @@ Partial Public Class Import
                     sLastImportedFile = sNewFileName
                 Catch ex As Exception
                     ' A failing patient is reported, and the loop continues with the next one.
-                    ExceptionMessage(ex, "Error in File: " & aPatientList(iCount).FileName, False)
+                    PatientDataManagement.ExceptionMessage(ex, "Error in File: " & aPatientList(iCount).FileName, False)
                     MessageBox.Show("Error in File: " & aPatientList(iCount).FileName)
                 End Try
 

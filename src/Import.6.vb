@@ -451,7 +451,7 @@ Partial Public Class Import
                 End If
             Loop Until bLastByte = 165
         Catch ex As Exception
-            ExceptionMessage(ex, "HHU_SyncPCTrans failed", False)
+            PatientDataManagement.ExceptionMessage(ex, "HHU_SyncPCTrans failed", False)
             boolFailedCommunication = True
         End Try
 
@@ -618,7 +618,7 @@ Partial Public Class Import
                         senddata(128 + y) = receivebuf(y)
                     Next y
                 Catch ex As Exception
-                    ExceptionMessage(ex, "HHU_ReadOnePatientData failed", False)
+                    PatientDataManagement.ExceptionMessage(ex, "HHU_ReadOnePatientData failed", False)
                     boolSuccess = False
                 End Try
                 If boolSuccess Then

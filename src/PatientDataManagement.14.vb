@@ -69,7 +69,7 @@ Partial Public Class PatientDataManagement
                 ' The watcher is switched off while the patient files are written, and its
                 ' previous state is saved. The same condition guards the restore below, so
                 ' boolOldWatcherMode is only read when it has been set.
-                If GLB_Settings.boolMasterMode And Environment.OSVersion.Platform = System.PlatformID.Win32NT Then
+                If GLB_Settings.boolMasterMode And Environment.OSVersion.Platform <> System.PlatformID.Win32Windows Then
                     boolOldWatcherMode = FileSystemWatcher_DatabaseChanged.EnableRaisingEvents
                     FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = False
                 End If
@@ -155,7 +155,7 @@ Partial Public Class PatientDataManagement
                 End If
 ' Both early exits jump here so the watcher state is still restored.
 MoveExam_Exit:
-                If GLB_Settings.boolMasterMode And Environment.OSVersion.Platform = System.PlatformID.Win32NT Then
+                If GLB_Settings.boolMasterMode And Environment.OSVersion.Platform <> System.PlatformID.Win32Windows Then
                     FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = boolOldWatcherMode
                 End If
             End If

@@ -236,7 +236,7 @@ Partial Public Class PatientDataManagement
                         ' not raise database-changed events. It is then restored to its previous
                         ' state rather than forced on, and both checks must use the same
                         ' condition.
-                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
                             bEventsEnabled = FileSystemWatcher_DatabaseChanged.EnableRaisingEvents
                             FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = False
                         End If
@@ -251,7 +251,7 @@ Partial Public Class PatientDataManagement
                         Catch ex As Exception
                             Call ExceptionMessage(ex, "DeleteExamination (extended) failed: >" & sFilename & "<", False)
                         End Try
-                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
                             FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = bEventsEnabled
                         End If
                         ' The file is read again after deletion so the search database row, keyed
@@ -293,7 +293,7 @@ Partial Public Class PatientDataManagement
                             iItemCounter = iItemCounter + 1
                         Next SRow
 
-                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
                             bEventsEnabled = FileSystemWatcher_DatabaseChanged.EnableRaisingEvents
                             FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = False
                         End If
@@ -301,7 +301,7 @@ Partial Public Class PatientDataManagement
                         LogInfoMessage("btn_DeleteExamination_Click: >" & sFilename & "<")
                         TempPat.DeleteExamination(sFilename, arExaminationIndex, False)
 
-                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                        If Main.GLB_Settings.boolMasterMode And System.Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
                             FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = bEventsEnabled
                         End If
                     End If
@@ -314,7 +314,7 @@ Partial Public Class PatientDataManagement
         End If
 
     End Sub
-    Private Sub btn_ExportHecht_Click(sender As Object, e As EventArgs) Handles btn_ExportHecht.Click
+    Private Sub btn_ExportHecht_Click(sender As Object, e As EventArgs) Handles btn_ExportMinetia.Click
         Dim iRow As Integer
         Dim sRow As DataGridViewRow
         Dim sRows As DataGridViewSelectedRowCollection
@@ -325,7 +325,7 @@ Partial Public Class PatientDataManagement
         ' Reset on every click so the flag from an earlier extended-search export does not carry
         ' into a per-patient export.
         Export.boolExportExamIndexList = False
-        If Not Main.GLB_Settings.sHechtEmailSender = "" Then
+        If Not Main.GLB_Settings.sMinetiaEmailSender = "" Then
             If GLB_boolSearchMode = True And CheckBox_ExtendedSearch.Checked Then
                 ReDim sPatientfiles(0), riInternalID(0), areExaminations(0, 0)
 
@@ -335,7 +335,7 @@ Partial Public Class PatientDataManagement
                     Export.boolExportExamIndexList = True
                     Export.sPatientfiles = sPatientfiles
                     Export.arExaminationIndex = areExaminations
-                    Export.ExportHecht()
+                    Export.ExportMinetia()
                     Me.Cursor = Cursors.Arrow
                     DataGridView_ExaminationList.ClearSelection()
                 End If
@@ -377,13 +377,13 @@ Partial Public Class PatientDataManagement
                         Export.iExaminationIndex = arExaminationIndex
                     End If
 
-                    Export.ExportHecht()
+                    Export.ExportMinetia()
                     Me.Cursor = Cursors.Arrow
                     DataGridView_ExaminationList.ClearSelection()
                 End If
             End If
         Else
-            MessageBox.Show(Language.T(3982, "Please set the your email-address in the tabpage >Hecht< within the settings-menu."), Language.T(3981, "Error: Sender-emailaddress has not been set"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Language.T(3982, "Please set the your email-address in the tabpage >Minetia< within the settings-menu."), Language.T(3981, "Error: Sender-emailaddress has not been set"), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
     End Sub

@@ -60,6 +60,20 @@ Partial Public Class PatientDataManagement
     Friend WithEvents btn_ExportHecht As System.Windows.Forms.Button
     Dim GLB_boolLockChangeEvent As Boolean = False
 
+    ' Column positions in DataGridView_Patients (tblPatient order) and DataGridView_ExaminationList.
+    Private Const PCOL_sex As Integer = 5
+    Private Const PCOL_Option1 As Integer = 6
+    Private Const PCOL_Option2 As Integer = 7
+    Private Const PCOL_Option3 As Integer = 8
+    Private Const PCOL_Option4 As Integer = 9
+    Private Const PCOL_Option5 As Integer = 10
+    Private Const EXCOL_DateTime As Integer = 1
+    Private Const EXCOL_Device As Integer = 3
+    Private Const EXCOL_Eye As Integer = 4
+    Private Const EXCOL_UntTyp As Integer = 5
+    Private Const EXCOL_InfoText As Integer = 6
+    Private Const EXCOL_Result As Integer = 7
+
 #End Region ''Definitions''
 
 

@@ -234,8 +234,8 @@ Partial Public Class PatientDataManagement
 
                 ' Names are cut to 30 characters before both the row and the patient file are
                 ' written, so both hold the same text.
-                If Len(GDT.sNachname) > 30 Then GDT.sNachname = Left(GDT.sNachname, 30)
-                If Len(GDT.sVorname) > 30 Then GDT.sVorname = Left(GDT.sVorname, 30)
+                If Len(GDT.sNachname) > 30 Then GDT.sNachname = Strings.Left(GDT.sNachname, 30)
+                If Len(GDT.sVorname) > 30 Then GDT.sVorname = Strings.Left(GDT.sVorname, 30)
                 If Len(GDT.sNachname) <> 0 Then newPatient.Item("LastName") = GDT.sNachname
                 If Len(GDT.sVorname) <> 0 Then newPatient.Item("FirstName") = GDT.sVorname
                 newPatient.Item("DateOfBirth") = GDT.dDOB
@@ -254,7 +254,7 @@ Partial Public Class PatientDataManagement
                 ' only creating the file depends on that.
                 If Not boolFound Then
                     Dim CurrentCommandCount As Integer = 0
-                    Dim currentEncoding As Text.Encoding = Text.Encoding.Default
+                    Dim currentEncoding As System.Text.Encoding = System.Text.Encoding.Default
                     Dim codepage As Integer = currentEncoding.CodePage
                     ' A zero code page in the record means the system ANSI code page is used.
                     If GDT.iCodePage <> 0 Then codepage = GDT.iCodePage
@@ -296,7 +296,7 @@ Partial Public Class PatientDataManagement
         Dim cb_Patient As OleDbCommandBuilder
         Dim newPatient As DataRow
         Dim i, j, k As Integer
-        Dim currentEncoding As Text.Encoding = Text.Encoding.Default
+        Dim currentEncoding As System.Text.Encoding = System.Text.Encoding.Default
         Dim iCurrentCommandCount As Integer = 0
         Dim iCodePage As Integer = currentEncoding.CodePage
         Dim bInfoOK As Boolean
@@ -423,8 +423,8 @@ Partial Public Class PatientDataManagement
             Dim dataTable_Patient As DataTable = dataset_Patient.Tables("tblPatient")
             newPatient = dataTable_Patient.NewRow()
 
-            If Len(GDT.sNachname) > 30 Then GDT.sNachname = Left(GDT.sNachname, 30)
-            If Len(GDT.sVorname) > 30 Then GDT.sVorname = Left(GDT.sVorname, 30)
+            If Len(GDT.sNachname) > 30 Then GDT.sNachname = Strings.Left(GDT.sNachname, 30)
+            If Len(GDT.sVorname) > 30 Then GDT.sVorname = Strings.Left(GDT.sVorname, 30)
             If Len(GDT.sNachname) <> 0 Then newPatient.Item("LastName") = GDT.sNachname
             If Len(GDT.sVorname) <> 0 Then newPatient.Item("FirstName") = GDT.sVorname
             newPatient.Item("DateOfBirth") = GDT.dDOB

@@ -6,10 +6,6 @@ Imports System.Threading
 Partial Public Class PatientDataManagement
     Inherits System.Windows.Forms.Form
 
-    <DllImport("user32.dll", EntryPoint:="PostMessage", CharSet:=CharSet.Auto, SetLastError:=True)>
-    Private Shared Function PostMessage(hWnd As Integer, msg As Integer, wParam As Integer, lParam As Long) As Integer
-    End Function
-
     Public Sub InitMinetia()
         Dim sExportFolder
 
@@ -251,7 +247,7 @@ Partial Public Class PatientDataManagement
         ' that does not match the embedded file makes the icon fail to load.
         myIcon = New Icon(Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("PatientDataManagement.oculus.ico"))
 
-        Select Case OEM_VENDORNAME
+        Select Case Devices.OEM_VENDORNAME
             Case Is = "OCULUS"
                 myIcon = New Icon(Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("PatientDataManagement.oculus.ico"))
             Case Is = "LORLELIN"
@@ -261,7 +257,7 @@ Partial Public Class PatientDataManagement
         End Select
         Me.Icon = myIcon
 
-        If OEM_VENDORNAME = "Pellavel" Then
+        If Devices.OEM_VENDORNAME = "Pellavel" Then
             Me.BackColor = Color.FromArgb(30, 51, 85)
             ' The frames, labels and filter controls copy this colour, so it is set first.
             fr_Patient.ForeColor = Color.FromArgb(253, 166, 0)

@@ -67,7 +67,6 @@ Partial Public Class PatientDataManagement
         ' The form is hidden while saved geometry is applied. Whether it becomes visible is
         ' decided after the settings and default patient are read.
         Hide()
-        Me.WindowState = CType(tmp_MainWindowState, FormWindowState)
         Me.Left = tmp_MainWindowLeft
         Me.Top = tmp_MainWindowTop
         Me.Height = tmp_MainWindowHeight
@@ -97,6 +96,9 @@ Partial Public Class PatientDataManagement
             End If
         End If
         Application.DoEvents()
+        ' Mono hangs showing a form inside Load whose state was set to Maximized while hidden, so
+        ' the saved state is applied once the visibility is decided.
+        Me.WindowState = CType(tmp_MainWindowState, FormWindowState)
 
         ' The exe-relative tmp_file folder was only a starting value. From here on, the configured
         ' temp path is used.
@@ -105,7 +107,7 @@ Partial Public Class PatientDataManagement
 
         Application.DoEvents()
 
-        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+        If Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
             FileSystemWatcher_HL7.Path = Main.GLB_Settings.sHL7inputPath
             FileSystemWatcher_HL7.Filter = "*.*"
             ' A missing input folder switches the feature off for this session instead of failing
@@ -617,13 +619,13 @@ Partial Public Class PatientDataManagement
         End If
     End Sub
     ''' <summary>
-    ''' The database folder is watched only in master mode, when the folder exists, and on NT
-    ''' platforms.
+    ''' The database folder is watched only in master mode, when the folder exists, and not on
+    ''' Windows 9x.
     ''' </summary>
     Private Sub EnableFileSystemWatcherDB()
         If Main.GLB_Settings.boolMasterMode Then
             If Directory.Exists(Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainDataPath) Then
-                If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                If Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
                     FileSystemWatcher_DatabaseChanged.Path = Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainDataPath
                     FileSystemWatcher_DatabaseChanged.Filter = "????????.???"
                     FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = True

@@ -137,7 +137,7 @@ Partial Public Class PatientDataManagement
         Language.GetLangLabel()
         Language.ReadLanguage()
 
-        Me.Text = OEM_VENDORNAME & "  -  " & Language.T(1000, "Patient Data Management")
+        Me.Text = Devices.OEM_VENDORNAME & "  -  " & Language.T(1000, "Patient Data Management")
 
         Label_Sex.Text = Language.T(4007, "Sex") + ":"
         lbl_LastName.Text = Language.T(2102, "Last name:")

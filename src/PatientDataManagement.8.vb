@@ -136,7 +136,7 @@ Partial Public Class PatientDataManagement
 
         ' From here on boolOK means the Hecht export button is shown; the branch further down
         ' relies on it.
-        boolOK = GLB_Settings.boolHechtAktiv
+        boolOK = GLB_Settings.boolMinetiaAktiv
         iNoOfElements = 3
         If boolOK Then
             iNoOfElements = iNoOfElements + 1
@@ -161,13 +161,13 @@ Partial Public Class PatientDataManagement
         iTmp = iTmp + btn_Import.Width + 10
         If boolOK Then
 
-            btn_ExportHecht.Visible = True
-            btn_ExportHecht.Size = btn_Import.Size
-            btn_ExportHecht.Top = btn_Import.Top
-            btn_ExportHecht.Left = iTmp
+            btn_ExportMinetia.Visible = True
+            btn_ExportMinetia.Size = btn_Import.Size
+            btn_ExportMinetia.Top = btn_Import.Top
+            btn_ExportMinetia.Left = iTmp
             iTmp = iTmp + btn_Import.Width + 10
         Else
-            btn_ExportHecht.Visible = False
+            btn_ExportMinetia.Visible = False
         End If
 
         ' The delete button follows whichever of Export or ExportHecht is last, using the
@@ -175,11 +175,11 @@ Partial Public Class PatientDataManagement
         btn_DeletePatient.Left = iTmp
         iTmp = iTmp + btn_Import.Width + 10
         If boolWipeDB Then
-            btn_HechtWipeDB.Size = btn_Import.Size
-            btn_HechtWipeDB.Left = iTmp
+            btn_MinetiaWipeDB.Size = btn_Import.Size
+            btn_MinetiaWipeDB.Left = iTmp
             iTmp = iTmp + btn_Import.Width + 10
-            btn_HechtWipeDB.Top = btn_Import.Top
-            btn_HechtWipeDB.Visible = True
+            btn_MinetiaWipeDB.Top = btn_Import.Top
+            btn_MinetiaWipeDB.Visible = True
         End If
 
         ' Die Group um den einzelnen Patienten positionieren
@@ -329,7 +329,7 @@ Partial Public Class PatientDataManagement
                             ' For this one vendor name the device filter stays hidden, but
                             ' iTop has already moved down, so an empty row is left where it
                             ' would have been.
-                            If OEM_VENDORNAME = "Keeler" Then
+                            If Devices.OEM_VENDORNAME = "Keeler" Then
                             Else
                                 Label_Device.Top = iTop
                                 ComboBox_Device.Top = iTop

@@ -102,7 +102,7 @@ Partial Public Class PatientDataManagement
         DataGridView_ExaminationList.Enabled = False
         btn_Import.Enabled = False
         btn_Export.Enabled = False
-        btn_ExportHecht.Enabled = False
+        btn_ExportMinetia.Enabled = False
         btn_DeleteExamination.Enabled = False
         btn_DeletePatient.Enabled = False
 
@@ -138,7 +138,7 @@ Partial Public Class PatientDataManagement
         DataGridView_ExaminationList.Enabled = True
         btn_Import.Enabled = True
         btn_Export.Enabled = True
-        btn_ExportHecht.Enabled = True
+        btn_ExportMinetia.Enabled = True
         btn_DeleteExamination.Enabled = True
         btn_DeletePatient.Enabled = True
 

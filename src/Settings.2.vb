@@ -85,18 +85,18 @@ Partial Public Class Settings
             boolChanged = True
         End If
         For i = 1 To 8
-            If myImportExaminationViewItems_Load.Item(i).iWidth <> myImportExaminationViewItems.Item(i).iWidth Then
+            If myImportExaminationViewItems_Load(i).iWidth <> myImportExaminationViewItems(i).iWidth Then
                 boolChanged = True
             End If
-            If myImportExaminationViewItems_Load.Item(i).boolVisible <> myImportExaminationViewItems.Item(i).boolVisible Then
+            If myImportExaminationViewItems_Load(i).boolVisible <> myImportExaminationViewItems(i).boolVisible Then
                 boolChanged = True
             End If
         Next i
         For i = 1 To 12
-            If myImportPatientViewItems_Load.Item(i).iWidth <> myImportPatientViewItems.Item(i).iWidth Then
+            If myImportPatientViewItems_Load(i).iWidth <> myImportPatientViewItems(i).iWidth Then
                 boolChanged = True
             End If
-            If myImportPatientViewItems_Load.Item(i).boolVisible <> myImportPatientViewItems.Item(i).boolVisible Then
+            If myImportPatientViewItems_Load(i).boolVisible <> myImportPatientViewItems(i).boolVisible Then
                 boolChanged = True
             End If
         Next i
@@ -120,8 +120,8 @@ Partial Public Class Settings
         Dim icultureEnglish As CultureInfo = New CultureInfo("en-US")
         ' In terminal server mode the current directory is left as it is, and the relative file
         ' name resolves against it. Otherwise the file is written in sExePath.
-        If boolModeTerminalServer = False Then
-            Environment.CurrentDirectory = sExePath
+        If PatientDataManagement.boolModeTerminalServer = False Then
+            Environment.CurrentDirectory = PatientDataManagement.sExePath
         End If
 
         ' create the new xml file
@@ -148,12 +148,12 @@ Partial Public Class Settings
         For i = 1 To 10
             ' Format with an empty pattern gives plain digits, so the element names run from
             ' PatientViewItemVisible1 to PatientViewItemVisible10.
-            writer.WriteElementString("PatientViewItemVisible" + Format(i, ""), CStr(myImportPatientViewItems.Item(i).boolVisible))
-            writer.WriteElementString("PatientViewItemWidth" + Format(i, ""), CStr(myImportPatientViewItems.Item(i).iWidth))
+            writer.WriteElementString("PatientViewItemVisible" + Format(i, ""), CStr(myImportPatientViewItems(i).boolVisible))
+            writer.WriteElementString("PatientViewItemWidth" + Format(i, ""), CStr(myImportPatientViewItems(i).iWidth))
         Next i
         For i = 0 To 8
-            writer.WriteElementString("ExaminationViewItemVisible" + Format(i, ""), CStr(myImportExaminationViewItems.Item(i).boolVisible))
-            writer.WriteElementString("ExaminationViewItemWidth" + Format(i, ""), CStr(myImportExaminationViewItems.Item(i).iWidth))
+            writer.WriteElementString("ExaminationViewItemVisible" + Format(i, ""), CStr(myImportExaminationViewItems(i).boolVisible))
+            writer.WriteElementString("ExaminationViewItemWidth" + Format(i, ""), CStr(myImportExaminationViewItems(i).iWidth))
         Next i
         writer.WriteEndElement()
 
@@ -204,8 +204,8 @@ Partial Public Class Settings
         End If
 
         Dim icultureEnglish As CultureInfo = New CultureInfo("en-US")
-        If boolModeTerminalServer = False Then
-            Environment.CurrentDirectory = sExePath
+        If PatientDataManagement.boolModeTerminalServer = False Then
+            Environment.CurrentDirectory = PatientDataManagement.sExePath
         End If
 
         ' create the new xml file
@@ -232,12 +232,12 @@ Partial Public Class Settings
         writer.WriteElementString("SplitContainerRatio", sSplitContainerRatio)
         writer.WriteElementString("PatientFilterIndex", CStr(iPatientFilterIndex))
         For i = 1 To 10
-            writer.WriteElementString("PatientViewItemVisible" + Format(i, ""), CStr(myPatientViewItems.Item(i).boolVisible))
-            writer.WriteElementString("PatientViewItemWidth" + Format(i, ""), CStr(myPatientViewItems.Item(i).iWidth))
+            writer.WriteElementString("PatientViewItemVisible" + Format(i, ""), CStr(myPatientViewItems(i).boolVisible))
+            writer.WriteElementString("PatientViewItemWidth" + Format(i, ""), CStr(myPatientViewItems(i).iWidth))
         Next i
         For i = 0 To 8
-            writer.WriteElementString("ExaminationViewItemVisible" + Format(i, ""), CStr(myExaminationViewItems.Item(i).boolVisible))
-            writer.WriteElementString("ExaminationViewItemWidth" + Format(i, ""), CStr(myExaminationViewItems.Item(i).iWidth))
+            writer.WriteElementString("ExaminationViewItemVisible" + Format(i, ""), CStr(myExaminationViewItems(i).boolVisible))
+            writer.WriteElementString("ExaminationViewItemWidth" + Format(i, ""), CStr(myExaminationViewItems(i).iWidth))
         Next i
         writer.WriteEndElement()
 
@@ -266,7 +266,7 @@ Partial Public Class Settings
                 file_str = node.InnerText
             End If
         Catch ex As Exception
-            Call ExceptionMessage(ex, "Settings.ReadXMLString failed", False)
+            Call PatientDataManagement.ExceptionMessage(ex, "Settings.ReadXMLString failed", False)
         End Try
 
         Return file_str
@@ -338,8 +338,8 @@ Partial Public Class Settings
         Me.Cursor = Cursors.WaitCursor
 
         ' Alle Einstellungen in go.xml abspeichern
-        If boolModeTerminalServer = False Then
-            Environment.CurrentDirectory = sExePath
+        If PatientDataManagement.boolModeTerminalServer = False Then
+            Environment.CurrentDirectory = PatientDataManagement.sExePath
         End If
         ' create a backup of the xml file. Could be wrong, if it is not complete...
         If File.Exists(sIni) Then
@@ -665,19 +665,19 @@ Partial Public Class Settings
             'PAT & EXAM ViewItems
             iSum += iPatientFilterIndex
             For i = 1 To 10
-                If myPatientViewItems.Item(i).boolVisible Then
+                If myPatientViewItems(i).boolVisible Then
                     iSum += 1
                 End If
-                iSum += myPatientViewItems.Item(i).iWidth
+                iSum += myPatientViewItems(i).iWidth
             Next i
             For i = 0 To 8
-                If myExaminationViewItems.Item(i).boolVisible Then
+                If myExaminationViewItems(i).boolVisible Then
                     iSum += 1
                 End If
-                iSum += myExaminationViewItems.Item(i).iWidth
+                iSum += myExaminationViewItems(i).iWidth
             Next i
         Catch ex As Exception
-            Call ExceptionMessage(ex, "GO_Res.xml: Error calculating Hash", False)
+            Call PatientDataManagement.ExceptionMessage(ex, "GO_Res.xml: Error calculating Hash", False)
             iSum = 0
         End Try
         Return iSum

@@ -17,7 +17,7 @@ Partial Public Class Settings
 
         ' Die Zeichenfolge CurrentDirectory muss jedesmal neu gesetzt werden, weil das Programm eine Exe-Datei
         ' aus einem beliebigen Verzeichnis ausführt; dabei ändert sich auch CurrentDirectory
-        If Not boolModeTerminalServer Then Environment.CurrentDirectory = sExePath
+        If Not PatientDataManagement.boolModeTerminalServer Then Environment.CurrentDirectory = PatientDataManagement.sExePath
 
         ' Vorbelegung setzen:
 
@@ -128,7 +128,7 @@ Partial Public Class Settings
                     ' Closed here as well so the file is not left open after a read error.
                     .Close()
 
-                    ExceptionMessage(eInputError, "Reading go_res.xml failed.", False)
+                    PatientDataManagement.ExceptionMessage(eInputError, "Reading go_res.xml failed.", False)
 
                 End Try
             End With
@@ -196,7 +196,7 @@ Partial Public Class Settings
 
         Catch eInputError As Exception
 
-            ExceptionMessage(eInputError, "GO2x_LineInput failed", False)
+            PatientDataManagement.ExceptionMessage(eInputError, "GO2x_LineInput failed", False)
 
             boolFehler = True
 
@@ -211,7 +211,7 @@ Partial Public Class Settings
     Function CheckDCMTK() As Boolean
 
         ' Only findscu.exe is checked; other DCMTK tools are assumed to be present with it.
-        If File.Exists(sExePath & "\DCMTK\findscu.exe") Then Return True
+        If File.Exists(PatientDataManagement.sExePath & "\DCMTK\findscu.exe") Then Return True
         Return False
 
     End Function

@@ -40,8 +40,8 @@ Partial Public Class Settings
         ' Relative names such as go.xml below resolve against the current directory. In
         ' terminal-server mode the directory is left unchanged, so the file is looked up wherever
         ' the process was started.
-        If boolModeTerminalServer = False Then
-            System.Environment.CurrentDirectory = sExePath
+        If PatientDataManagement.boolModeTerminalServer = False Then
+            System.Environment.CurrentDirectory = PatientDataManagement.sExePath
         End If
 
         ' ------------------------------------------------------
@@ -53,13 +53,13 @@ Partial Public Class Settings
 
         ' Defines the main data path
         OcuDB(0).sConnectionString = ""
-        OcuDB(0).sMainDataPath = sExePath & "\" & GetLastPart(sExePath) & ".DAT"
+        OcuDB(0).sMainDataPath = PatientDataManagement.sExePath & "\" & GetLastPart(PatientDataManagement.sExePath) & ".DAT"
 
         ' bmp-Path : Standardpath like dat-File
-        OcuDB(0).sMainBitmapPath = sExePath & "\" & GetLastPart(sExePath) & ".BMP"
-        OcuDB(0).sDatabasePath = sExePath
-        OcuDB(0).sDatabasePathOld = sExePath
-        sTempPath = sExePath & "\TMP_FILE"
+        OcuDB(0).sMainBitmapPath = PatientDataManagement.sExePath & "\" & GetLastPart(PatientDataManagement.sExePath) & ".BMP"
+        OcuDB(0).sDatabasePath = PatientDataManagement.sExePath
+        OcuDB(0).sDatabasePathOld = PatientDataManagement.sExePath
+        sTempPath = PatientDataManagement.sExePath & "\TMP_FILE"
 
         ' Slot 0 is the standard database set up above. Slots 1 to MAX_DB_COUNT start empty and
         ' disabled until the file enables them.
@@ -538,7 +538,7 @@ Partial Public Class Settings
                                                         Devices.aDevices(a).bKnowsRelFolder = True
                                                         Devices.aDevices(a).bKnowsMultipleDevices = True
                                                 End Select
-                                                LogInfoMessage($"Evaluate Fileversion : >{Devices.aDevices(a).sProgramFile}<, >{sProgramFileName}<, {lngVersion}, quotes={Devices.aDevices(a).bKnowsQuotes}, relFolder={Devices.aDevices(a).bKnowsRelFolder}")
+                                                PatientDataManagement.LogInfoMessage($"Evaluate Fileversion : >{Devices.aDevices(a).sProgramFile}<, >{sProgramFileName}<, {lngVersion}, quotes={Devices.aDevices(a).bKnowsQuotes}, relFolder={Devices.aDevices(a).bKnowsRelFolder}")
                                             End If
 
                                         Case "DataPath" : Devices.aDevices(a).sDataPath = .Value
@@ -589,12 +589,12 @@ Partial Public Class Settings
         ' Check if an old GO.CFG and GO.INI exists
         Dim bGO_CFG_INI_Exist As Boolean
         Dim bGO_CFG_INI_AlreadyParsed As Boolean
-        bGO_CFG_INI_Exist = File.Exists(sExePath & "\" & "GO.CFG")
-        bGO_CFG_INI_AlreadyParsed = File.Exists(sExePath & "\" & "GO.CFG.parsed")
+        bGO_CFG_INI_Exist = File.Exists(PatientDataManagement.sExePath & "\" & "GO.CFG")
+        bGO_CFG_INI_AlreadyParsed = File.Exists(PatientDataManagement.sExePath & "\" & "GO.CFG.parsed")
         ' Migration runs once. After a successful parse GO.CFG is copied to GO.CFG.parsed and
         ' deleted, and the marker alone blocks another run.
         If bGO_CFG_INI_Exist = True And bGO_CFG_INI_AlreadyParsed = False Then
-            fstr_old = New System.IO.FileStream(sExePath & "\" & "GO.CFG", FileMode.Open, FileAccess.Read)
+            fstr_old = New System.IO.FileStream(PatientDataManagement.sExePath & "\" & "GO.CFG", FileMode.Open, FileAccess.Read)
             infoReader = New System.IO.StreamReader(fstr_old)
             br_old = New System.IO.BinaryReader(fstr_old)
 
@@ -618,16 +618,16 @@ Partial Public Class Settings
                 sDbPath = Directory.GetParent(OcuDB(0).sMainDataPath)
                 OcuDB(0).sDatabasePath = sDbPath.ToString()
                 ' This falls back to the program folder if the parent folder does not exist.
-                If False = Directory.Exists(OcuDB(0).sDatabasePath) Then OcuDB(0).sDatabasePath = sExePath
+                If False = Directory.Exists(OcuDB(0).sDatabasePath) Then OcuDB(0).sDatabasePath = PatientDataManagement.sExePath
 
                 OcuDB(0).sDataBaseFile = OcuDB(0).sDatabasePath & "\" & "catalog.mdb"
 
                 ' A new catalog is seeded from empty.mdb only when none exists, and a firststart
                 ' marker file is dropped next to the program.
-                If File.Exists(sExePath & "\" & "empty.mdb") And Not File.Exists(OcuDB(0).sDataBaseFile) Then
-                    File.Copy(sExePath & "\" & "empty.mdb", OcuDB(0).sDataBaseFile, True)
+                If File.Exists(PatientDataManagement.sExePath & "\" & "empty.mdb") And Not File.Exists(OcuDB(0).sDataBaseFile) Then
+                    File.Copy(PatientDataManagement.sExePath & "\" & "empty.mdb", OcuDB(0).sDataBaseFile, True)
                     Dim fsNew As FileStream
-                    fsNew = File.Create(sExePath & "\" & "firststart", 1, FileOptions.None)
+                    fsNew = File.Create(PatientDataManagement.sExePath & "\" & "firststart", 1, FileOptions.None)
                     fsNew.Close()
                 End If
 
@@ -692,12 +692,12 @@ Partial Public Class Settings
                 ' This marks that settings were migrated, so WriteIniFile stores them in the XML
                 ' at the end.
                 bDataExibitExists = True
-                File.Copy(sExePath & "\" & "GO.CFG", sExePath & "\" & "GO.CFG.parsed", True)
-                File.Delete(sExePath & "\" & "GO.CFG")
+                File.Copy(PatientDataManagement.sExePath & "\" & "GO.CFG", PatientDataManagement.sExePath & "\" & "GO.CFG.parsed", True)
+                File.Delete(PatientDataManagement.sExePath & "\" & "GO.CFG")
 
                 ' read GO.ini (will be deleted later)
-                If File.Exists(sExePath & "\" & "GO.INI") Then
-                    fstr_old = New System.IO.FileStream(sExePath & "\" & "GO.INI", FileMode.Open, FileAccess.Read)
+                If File.Exists(PatientDataManagement.sExePath & "\" & "GO.INI") Then
+                    fstr_old = New System.IO.FileStream(PatientDataManagement.sExePath & "\" & "GO.INI", FileMode.Open, FileAccess.Read)
                     br_old = New System.IO.BinaryReader(fstr_old)
 
                     ' Every read checks for end of file first; at the end, ibLowZero keeps the
@@ -753,7 +753,7 @@ Partial Public Class Settings
                     fstr_old.Close()
 
                     ' GO.INI is read only as part of a GO.CFG migration and is deleted afterwards.
-                    File.Delete(sExePath & "\" & "GO.INI")
+                    File.Delete(PatientDataManagement.sExePath & "\" & "GO.INI")
                 End If ' GO.INI existiert
             End If ' Erste Zeile des Files war die richtige Versionsvermerk 
         End If  ' GO.CFG vorhanden

@@ -24,8 +24,8 @@ Partial Public Class Settings
 
         ' go_import.xml is opened by a relative path, so it is read from the program folder. In
         ' terminal server mode it comes from whatever directory is current.
-        If Not (boolModeTerminalServer) Then
-            Environment.CurrentDirectory = sExePath
+        If Not (PatientDataManagement.boolModeTerminalServer) Then
+            Environment.CurrentDirectory = PatientDataManagement.sExePath
         End If
 
         ' Defaults are set first, so a missing file, or a file that lacks some elements, leaves
@@ -150,7 +150,7 @@ Partial Public Class Settings
             End If
         Next i
 
-        For i = 1 To iDevicesCount
+        For i = 1 To Devices.iDevicesCount
             If (Directory.Exists(Devices.aDevices(i).sDataPath)) Then
                 Devices.aDevices(i).sDataPathShort = Devices.aDevices(i).sDataPath
             End If
@@ -176,7 +176,7 @@ Partial Public Class Settings
                 End If
             Next i
 
-            For i = 1 To iDevicesCount
+            For i = 1 To Devices.iDevicesCount
                 If (Directory.Exists(Devices.aDevices(i).sDataPath)) Then
                     Devices.aDevices(i).sDataPathShort = ocu32ext.ShortPathName(Devices.aDevices(i).sDataPath)
                 End If
@@ -261,7 +261,7 @@ Partial Public Class Settings
 
         device_found = False
         cb_Devices.Items.Clear()
-        For i = 1 To iDevicesCount
+        For i = 1 To Devices.iDevicesCount
             cb_Devices.Items.Add(Devices.aDevices(i))
             ' Das erste aktive Gerät auswählen
             If ((Devices.aDevices(i).bEnabled = True) And (device_found = False)) Then
@@ -388,18 +388,18 @@ Partial Public Class Settings
             CheckBox_CorvisAutoimportEnable.Enabled = False
 
         End If
-        Label_VersionNumber.Text = "Version: " & sVersion
+        Label_VersionNumber.Text = "Version: " & PatientDataManagement.sVersion
 
-        TextBox_HechtEmailSender.Text = sHechtEmailSender
-        CheckBox_Activate_Hecht.Checked = boolHechtAktiv
-        TextBox_Hecht_KundenNummer.Text = sHechtKundenNummer
+        TextBox_MinetiaEmailSender.Text = sMinetiaEmailSender
+        CheckBox_Activate_Minetia.Checked = boolMinetiaAktiv
+        TextBox_Minetia_KundenNummer.Text = sMinetiaKundenNummer
 
-        CheckBox_Hecht_OpenExportFolder.Checked = boolHechtOpenExportFolder
+        CheckBox_Minetia_OpenExportFolder.Checked = boolMinetiaOpenExportFolder
 
-        TextBox_Hecht_ExportFolder.Text = sHechtExportFolder
+        TextBox_Minetia_ExportFolder.Text = sMinetiaExportFolder
 
-        CheckBox_Hecht_AnonymizeZIP.Checked = boolHechtAnonymizeData
-        TextBox_Hecht_URL.Text = sHechtURL
+        CheckBox_Minetia_AnonymizeZIP.Checked = boolMinetiaAnonymizeData
+        TextBox_Minetia_URL.Text = sMinetiaURL
 
         ' Both updates read the current combo selections, so they must come after the lists are
         ' filled.
@@ -407,7 +407,7 @@ Partial Public Class Settings
         UpdateDatabaseWindow()
 
         ' The Modality Worklist group is shown only when DCMTK\findscu.exe exists under sExePath.
-        If (Not File.Exists(sExePath & "\DCMTK\findscu.exe")) Then
+        If (Not File.Exists(PatientDataManagement.sExePath & "\DCMTK\findscu.exe")) Then
             GroupBox_DICOM_MWL.Visible = False
         End If
         ' Set only after every control has been filled.
@@ -626,31 +626,31 @@ Partial Public Class Settings
         ToolTip_DataPath.SetToolTip(btn_DataPath, Language.T(2920, "This path should be situated on a local drive. (e.g. C:...)"))
         ToolTip_DataPath.SetToolTip(ed_TempPath, Language.T(2920, "This path should be situated on a local drive. (e.g. C:...)"))
 
-        TabPage_Hecht.Text = sHechtName
-        Label_Hecht_EmailSender.Text = Language.T(3986, "Your Emailaddress:")
-        CheckBox_Activate_Hecht.Text = Language.T(2906, "Active")
-        Label_Hecht_KundenNummer.Text = Language.T(3989, "Customer number:")
-        CheckBox_Hecht_OpenExportFolder.Text = Language.T(3991, "Open folder after generating export file")
-        Label_Hecht_ExportFolder.Text = Language.T(3988, "Output folder") & ":"
-        CheckBox_Hecht_AnonymizeZIP.Text = Language.T(3207, "Anonymous data")
-        Label_Hecht_URL.Text = "URL:"
+        TabPage_Minetia.Text = sMinetiaName
+        Label_Minetia_EmailSender.Text = Language.T(3986, "Your Emailaddress:")
+        CheckBox_Activate_Minetia.Text = Language.T(2906, "Active")
+        Label_Minetia_KundenNummer.Text = Language.T(3989, "Customer number:")
+        CheckBox_Minetia_OpenExportFolder.Text = Language.T(3991, "Open folder after generating export file")
+        Label_Minetia_ExportFolder.Text = Language.T(3988, "Output folder") & ":"
+        CheckBox_Minetia_AnonymizeZIP.Text = Language.T(3207, "Anonymous data")
+        Label_Minetia_URL.Text = "URL:"
         Label_DefaultPat_Encoding.Text = Language.T(2980, "Encoding:")
     End Sub
 
 #End Region
 
-    Private Sub Button_Hecht_ExportFolder_Click(sender As Object, e As EventArgs) Handles Button_Hecht_ExportFolder.Click
+    Private Sub Button_Minetia_ExportFolder_Click(sender As Object, e As EventArgs) Handles Button_Minetia_ExportFolder.Click
         Dim sTempPath As String
 
         ' The current folder is preset, so cancelling the browser leaves SelectedPath, and thus
         ' the stored value, unchanged.
-        FolderBrowserDialog.SelectedPath = Main.GLB_Settings.sHechtExportFolder
+        FolderBrowserDialog.SelectedPath = Main.GLB_Settings.sMinetiaExportFolder
         FolderBrowserDialog.ShowDialog()
         sTempPath = FolderBrowserDialog.SelectedPath
 
         ' Written to Main.GLB_Settings at once, not through the Save button.
-        Main.GLB_Settings.sHechtExportFolder = sTempPath
-        TextBox_Hecht_ExportFolder.Text = sTempPath
+        Main.GLB_Settings.sMinetiaExportFolder = sTempPath
+        TextBox_Minetia_ExportFolder.Text = sTempPath
     End Sub
 
     Private Sub btn_Settings_Cancel_Click(sender As Object, e As EventArgs) Handles btn_Settings_Cancel.Click

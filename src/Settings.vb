@@ -177,6 +177,13 @@ Partial Public Class Settings
     Public boolHechtAnonymizeData As Boolean
     Public sHechtExportFolder As String
     Public sHechtURL As String
+    Public sMinetiaEmailSender As String
+    Public boolMinetiaAktiv As Boolean
+    Public sMinetiaKundenNummer As String
+    Public boolMinetiaOpenExportFolder As Boolean
+    Public boolMinetiaAnonymizeData As Boolean
+    Public sMinetiaExportFolder As String
+    Public sMinetiaURL As String
 
 
     Public sHL7inputPath As String

@@ -55,6 +55,7 @@ Partial Public Class Settings
     Public boolCloseAppAfterImportU12 As Boolean = True
 
     Public sHechtName As String = "Hecht"
+    Public sMinetiaName As String = "Minetia"
 
     Public iPatientFilterIndex As Integer = 0
     ''' <summary>

@@ -515,7 +515,7 @@ ExitFalsch:
                 End Using
                 iNum = Val(sData)
             Catch ex As Exception
-                ExceptionMessage(ex, "TempPat.GetFileNum failed", False)
+                PatientDataManagement.ExceptionMessage(ex, "TempPat.GetFileNum failed", False)
             End Try
         End If
         Return iNum
@@ -595,7 +595,7 @@ ExitFalsch:
                     If (iIndizeSIF <> -1) Then
                         sBildPath = Trim$(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath + "\" + ei.ExamInfo(iIndizeSIF).sBMPFile)
                         If File.Exists(sBildPath) Then
-                            LogInfoMessage("DeleteExamination(" + sFileName + "), >" + sBildPath + ")")
+                            PatientDataManagement.LogInfoMessage("DeleteExamination(" + sFileName + "), >" + sBildPath + ")")
                             Try
                                 IO.File.SetAttributes(sBildPath, IO.FileAttributes.Normal)
                             Catch

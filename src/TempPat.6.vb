@@ -22,7 +22,7 @@ Partial Public Class TempPat
         Dim sTempMonth As String
 
         If Not File.Exists(sSourceFile) Then
-            LogInfoMessage("AnalysePatFile: File does not exist: " & sSourceFile)
+            PatientDataManagement.LogInfoMessage("AnalysePatFile: File does not exist: " & sSourceFile)
             Return Nothing
         End If
 
@@ -55,7 +55,7 @@ Partial Public Class TempPat
             If (bSourceBuffer(iDataStart + 5) And &HFFFFFFFF) <> 0 Then SourceExam(iSourceCount).bIsDeleted = True
             bTopoCP = bSourceBuffer(iDataStart + 6)
             If bTopoCP = 0 Then
-                LogInfoMessage("AnalysePatFile: PageCount=0. iSourceCount=" & CStr(iSourceCount) & "Merge canceled")
+                PatientDataManagement.LogInfoMessage("AnalysePatFile: PageCount=0. iSourceCount=" & CStr(iSourceCount) & "Merge canceled")
                 MessageBox.Show("Error: Invalid PageCount.")
                 Exit While
             End If
@@ -175,7 +175,7 @@ Partial Public Class TempPat
                 End If
             Next
         Catch ex As Exception
-            ExceptionMessage(ex, "updateExistingExams failed.", True)
+            PatientDataManagement.ExceptionMessage(ex, "updateExistingExams failed.", True)
             retVal = MergePatErrorCode.Failed
         End Try
         Return retVal
@@ -212,7 +212,7 @@ Partial Public Class TempPat
         If iExamNr Is Nothing Then
             sQueryInfoMessage &= ", iExamNr=Nothing"
         End If
-        LogInfoMessage("Call addNewExams: " & sQueryInfoMessage)
+        PatientDataManagement.LogInfoMessage("Call addNewExams: " & sQueryInfoMessage)
         Try
             For i = 1 To iSourceCount
                 If SourceExam(i).bSaved = False Then
@@ -235,7 +235,7 @@ Partial Public Class TempPat
                         'Patient require that only exams that contains exam are included in merge.
                         Call GetPatientInfoFromFile(sSourceFile, bLastChanged, sLastName, sFirstName, datBirthDay, sPatId, sMidName, sTitle, sSex, sDesLength, sOperatorId, bHasTomoFile, iBMPFileCount, iTomoFileCount)
                         sQueryInfoMessage = "Attachment does not exist. PatID: >" & sPatId & "<, Exam skipped: " & SourceExam(i).dDate
-                        Call LogInfoMessage("Call addNewExams: " & sQueryInfoMessage)
+                        Call PatientDataManagement.LogInfoMessage("Call addNewExams: " & sQueryInfoMessage)
                         Continue For
                     End If
 
@@ -284,13 +284,13 @@ Partial Public Class TempPat
                                                 PatchBMPPointer(arrayWithPointerPatched, 0, newBmpPath)
                                                 bw.Write(arrayWithPointerPatched, 0, SourceExam(i).iLength)
                                             Else
-                                                LogInfoMessage("AddExport Warning. File: >" & sBMPSourceFilename & "< does not exist")
+                                                PatientDataManagement.LogInfoMessage("AddExport Warning. File: >" & sBMPSourceFilename & "< does not exist")
                                             End If
                                         End If
                                     End If
                                     success2 = True
                                 Catch ex2 As Exception
-                                    ExceptionMessage(ex2, "Export failed", False)
+                                    PatientDataManagement.ExceptionMessage(ex2, "Export failed", False)
                                     Dim result As Integer = MessageBox.Show(ex2.Message, "", MessageBoxButtons.RetryCancel, MessageBoxIcon.Error, MessageBoxDefaultButton.Button2)
                                     If result = DialogResult.Cancel Then
                                         success2 = True
@@ -305,7 +305,7 @@ Partial Public Class TempPat
                             If boolMergeIsTempPatDat Then
                                 If System.IO.File.Exists(sSourceBMPPath & SourceExam(i).sBMPFile) = False Then
                                     If Trim(SourceExam(i).sBMPFile) <> "" Then
-                                        LogInfoMessage("Temp_pat.dat Warning: >" & sSourceBMPPath & SourceExam(i).sBMPFile & "< does not exist")
+                                        PatientDataManagement.LogInfoMessage("Temp_pat.dat Warning: >" & sSourceBMPPath & SourceExam(i).sBMPFile & "< does not exist")
                                         MessageBox.Show(">" & sSourceBMPPath & SourceExam(i).sBMPFile & "< does not exist", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                     End If
                                 End If
@@ -387,7 +387,7 @@ Merge:
                             End If
                         End If
                         If bSourceBuffer.Length < SourceExam(i).iPointer + SourceExam(i).iLength Then
-                            LogInfoMessage("Error in Patientfile: " + ControlChars.Quote + sSourceFile + ControlChars.Quote)
+                            PatientDataManagement.LogInfoMessage("Error in Patientfile: " + ControlChars.Quote + sSourceFile + ControlChars.Quote)
                             MessageBox.Show("Error in Patientfile: " + ControlChars.Quote + sSourceFile + ControlChars.Quote)
                         Else
                             binaryWriter.Write(bSourceBuffer, SourceExam(i).iPointer, SourceExam(i).iLength)
@@ -429,7 +429,7 @@ Merge:
                                                 End If
                                             Else
                                                 If Trim(SourceExam(i).sBMPFile) <> "" Then
-                                                    LogInfoMessage("MergePat: Bitmapfile > " & SourceExam(i).sBMPFile & " < does Not exist")
+                                                    PatientDataManagement.LogInfoMessage("MergePat: Bitmapfile > " & SourceExam(i).sBMPFile & " < does Not exist")
                                                     MessageBox.Show("Bitmapfile >" & sSourceBMPPath & SourceExam(i).sBMPFile & "< does not exist")
                                                 End If
                                             End If
@@ -449,10 +449,10 @@ Merge:
             End If
 
         Catch ex As Exception
-            ExceptionMessage(ex, "addNewExams failed.", True)
+            PatientDataManagement.ExceptionMessage(ex, "addNewExams failed.", True)
             retVal = MergePatErrorCode.Failed
         End Try
-        LogInfoMessage("Finished addNewExams")
+        PatientDataManagement.LogInfoMessage("Finished addNewExams")
         Return retVal
     End Function
 

@@ -38,11 +38,11 @@ Partial Public Class TempPat
         sTmp = sTmp & ", sAddExportPath=>" & sAddExportPath & "<"
         sTmp = sTmp & ", patchPatientHeaderInBinary=" & patchPatientHeaderInBinary
         sTmp = sTmp & ", boolMergeWithValidAttachmentOnly=" & boolMergeWithValidAttachmentOnly
-        LogInfoMessage("Call MergePatFile: " & sTmp)
+        PatientDataManagement.LogInfoMessage("Call MergePatFile: " & sTmp)
 
         iSourceCount = AnalysePatFile(sSourceFile, sSourceBuf, Examination)
         iTargetCount = AnalysePatFile(sTargetFile, sTargetBuf, TargetExam)
-        LogInfoMessage("MergePatFile: iSourceCount=" & iSourceCount & ", iTargetCount=" & iTargetCount)
+        PatientDataManagement.LogInfoMessage("MergePatFile: iSourceCount=" & iSourceCount & ", iTargetCount=" & iTargetCount)
 
         sTempFile = System.IO.Path.GetTempFileName()
         fs = New FileStream(sTempFile, FileMode.Create, FileAccess.Write)
@@ -165,7 +165,7 @@ Partial Public Class TempPat
                 Dim sBmpFile As String
                 ' Only the bitmap named by the first source exam is deleted here.
                 sBmpFile = sSourceBMPPath & Examination(1).sBMPFile
-                LogInfoMessage("MergePat - RemoveSourceExam: >" & sBmpFile & "<, >" & sSourceFile & "<")
+                PatientDataManagement.LogInfoMessage("MergePat - RemoveSourceExam: >" & sBmpFile & "<, >" & sSourceFile & "<")
                 If File.Exists(sBmpFile) Then
                     File.Delete(sBmpFile)
                 End If
@@ -186,7 +186,7 @@ Partial Public Class TempPat
                     Catch
                     End Try
                 Else
-                    LogWarningMessage("Call MergePatFile failed: sourcefilesize is smaller than targetfilesize! temp_pat:" & boolMergeIsTempPatDat & ", tempFileName=" & sTempFile)
+                    PatientDataManagement.LogWarningMessage("Call MergePatFile failed: sourcefilesize is smaller than targetfilesize! temp_pat:" & boolMergeIsTempPatDat & ", tempFileName=" & sTempFile)
                 End If
             End If
         End If
@@ -195,7 +195,7 @@ Partial Public Class TempPat
         If System.IO.File.Exists(sTempFile) Then
             File.Delete(sTempFile)
         End If
-        LogInfoMessage("Finished MergePatFile")
+        PatientDataManagement.LogInfoMessage("Finished MergePatFile")
     End Sub
     ''' <summary>
     ''' True when the target is no larger than the new file, and equal sizes pass. A 4096-byte

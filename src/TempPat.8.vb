@@ -274,7 +274,7 @@ Partial Public Class TempPat
             Catch ex As Exception
                 ' For an unknown iSourceCodepage the names and ID are decoded with the system
                 ' default encoding.
-                Call ExceptionMessage(ex, "File: " & sFile & " is corrupt.", False)
+                Call PatientDataManagement.ExceptionMessage(ex, "File: " & sFile & " is corrupt.", False)
                 MessageBox.Show("File: " & sFile & " is corrupt.")
                 sourceEncoding = Encoding.Default
                 codepage = sourceEncoding.CodePage
@@ -686,7 +686,7 @@ Partial Public Class TempPat
                 Catch ex As Exception
                     ' For an unknown codepage the system default encoding is used, and iCodePage
                     ' is updated so the caller sees the encoding actually applied.
-                    Call ExceptionMessage(ex, "File: " & sFile & " is corrupt.", False)
+                    Call PatientDataManagement.ExceptionMessage(ex, "File: " & sFile & " is corrupt.", False)
                     MessageBox.Show("File: " & sFile & " is corrupt.")
                     sourceEncoding = Encoding.Default
                     iCodePage = sourceEncoding.CodePage
@@ -696,7 +696,7 @@ Partial Public Class TempPat
                     sourceEncoding = Encoding.GetEncoding(CInt(Main.GLB_Settings.uiStandardCodepage))
                     iCodePage = CInt(Main.GLB_Settings.uiStandardCodepage)
                 Catch ex As Exception
-                    Call ExceptionMessage(ex, "Standard encoding is not valid. Codepage" & CStr(Main.GLB_Settings.uiStandardCodepage), False)
+                    Call PatientDataManagement.ExceptionMessage(ex, "Standard encoding is not valid. Codepage" & CStr(Main.GLB_Settings.uiStandardCodepage), False)
                     MessageBox.Show("Standard encoding is not valid. Codepage" & CStr(Main.GLB_Settings.uiStandardCodepage))
                     sourceEncoding = Encoding.Default
                     iCodePage = sourceEncoding.CodePage

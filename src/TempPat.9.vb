@@ -403,16 +403,16 @@ Partial Public Class TempPat
 
         ' -------------------- mdb variant -------------------------------
         If bUseMDB Then
-            If Not File.Exists(sExePath & "\empty.mdb") Then
+            If Not File.Exists(PatientDataManagement.sExePath & "\empty.mdb") Then
                 MessageBox.Show("Error: empty.mdb does not exist")
                 Exit Sub
             End If
 
             ' The database is only replaced by the empty template when the file already exists;
             ' otherwise nothing is copied.
-            If File.Exists(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sDataBaseFile) And File.Exists(sExePath & "\empty.mdb") Then
+            If File.Exists(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sDataBaseFile) And File.Exists(PatientDataManagement.sExePath & "\empty.mdb") Then
                 File.Delete(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sDataBaseFile)
-                File.Copy(sExePath & "\empty.mdb", GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sDataBaseFile)
+                File.Copy(PatientDataManagement.sExePath & "\empty.mdb", GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sDataBaseFile)
                 Try
                     ' Clears attributes such as read-only carried over from the template; a
                     ' failure is ignored.

@@ -1,0 +1,46 @@
+Imports System.IO
+
+''' <summary>A fresh program folder, and runs of the program in it through Launcher.</summary>
+Public Class ProgramRun
+    Implements IDisposable
+
+    Public ReadOnly Folder As String
+
+    Public Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "pdmtest_" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(Folder)
+        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ProgramRun).Assembly.CodeBase).LocalPath)
+        For Each sFile In {"PatientDataManagement.exe", "PatientDataManagement.pdb", "empty.mdb", "PatientDataManagement.Tests.exe", "xunit.assert.dll"}
+            File.Copy(Path.Combine(sBuild, sFile), Path.Combine(Folder, sFile))
+        Next
+    End Sub
+
+    Public Function FilePath(sName As String) As String
+        Return Path.Combine(Folder, sName)
+    End Function
+
+    Public Function AuditLog() As String
+        If Not File.Exists(FilePath("auditlog.txt")) Then Return ""
+        Return File.ReadAllText(FilePath("auditlog.txt"))
+    End Function
+
+    ''' <summary>Starts the program with these arguments and runs the scenario in its main window.</summary>
+    Public Sub Start(sScenario As String, ParamArray args() As String)
+        Dim info As New ProcessStartInfo("mono", "--debug PatientDataManagement.Tests.exe " & sScenario & " " & String.Join(" ", args)) With {
+            .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardError = True}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p As Process = Process.Start(info)
+            Dim sError As String = p.StandardError.ReadToEnd()
+            If Not p.WaitForExit(120000) Then
+                p.Kill()
+                Throw New TimeoutException("the program did not end")
+            End If
+            If p.ExitCode <> 0 Then Throw New Exception(sError)
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
+    End Sub
+
+End Class
