@@ -7,17 +7,24 @@ Imports System.Windows.Forms
 ''' (ProgramRun copies both there): Main runs with the given arguments, and once the main
 ''' window is up and idle the named scenario (Scenarios) runs in it and closes it.
 ''' Arguments: scenario name, then the program's own arguments. Exit code 0 when all went well.
+''' Message boxes are answered with their first button and their text is kept in messages.txt;
+''' other dialogs go to OnDialog, which a scenario sets.
 ''' </summary>
 Public Module Launcher
 
+    Public OnDialog As Action(Of Form)
     Private m_sScenario As String
     Private m_sError As String = ""
     Private m_boolDone As Boolean
+    Private ReadOnly m_seen As New HashSet(Of Form)
 
     Public Function Main(args() As String) As Integer
         m_sScenario = args(0)
         Dim program As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PatientDataManagement.exe"))
         AddHandler Application.Idle, AddressOf OnIdle
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick, AddressOf AnswerDialogs
+        answer.Start()
         Try
             program.EntryPoint.Invoke(Nothing, Nothing)
         Catch ex As Exception
@@ -31,7 +38,7 @@ Public Module Launcher
         If m_boolDone Then Exit Sub
         Dim main As Form = Nothing
         For Each f As Form In Application.OpenForms
-            If TypeOf f Is Global.PatientDataManagement.PatientDataManagement AndAlso f.Visible Then main = f
+            If TypeOf f Is Global.PatientDataManagement.PatientDataManagement AndAlso f.Visible AndAlso f.Enabled Then main = f
         Next
         If main Is Nothing Then Exit Sub
         m_boolDone = True
@@ -41,6 +48,20 @@ Public Module Launcher
             m_sError &= ex.InnerException.ToString
         End Try
         main.Close()
+    End Sub
+
+    Private Sub AnswerDialogs(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not f.Visible OrElse Not f.Modal OrElse m_seen.Contains(f) Then Continue For
+            m_seen.Add(f)
+            Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If text IsNot Nothing Then
+                File.AppendAllText("messages.txt", CStr(text.GetValue(f)) & Environment.NewLine)
+                f.Controls.OfType(Of Button)().OrderBy(Function(b) b.Left).First().PerformClick()
+            ElseIf OnDialog IsNot Nothing Then
+                OnDialog(f)
+            End If
+        Next
     End Sub
 
 End Module

@@ -24,6 +24,12 @@ Public Class ProgramRun
         Return File.ReadAllText(FilePath("auditlog.txt"))
     End Function
 
+    ''' <summary>The texts of the message boxes the program showed (Launcher answers them).</summary>
+    Public Function Messages() As String
+        If Not File.Exists(FilePath("messages.txt")) Then Return ""
+        Return File.ReadAllText(FilePath("messages.txt"))
+    End Function
+
     ''' <summary>Starts the program with these arguments and runs the scenario in its main window.</summary>
     Public Sub Start(sScenario As String, ParamArray args() As String)
         Dim info As New ProcessStartInfo("mono", "--debug PatientDataManagement.Tests.exe " & sScenario & " " & String.Join(" ", args)) With {

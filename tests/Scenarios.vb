@@ -1,9 +1,30 @@
 Imports System.Windows.Forms
+Imports Xunit
+Imports Program = PatientDataManagement.PatientDataManagement
 
 ''' <summary>What a user does in the main window; each runs inside the program (Launcher).</summary>
 Public Class Scenarios
 
     Public Shared Sub Nothing_(main As Form)
+    End Sub
+
+    ''' <summary>Types a new patient and saves it.</summary>
+    Public Shared Sub NewPatient(main As Form)
+        Dim m = CType(main, Program)
+        m.btn_NewPatient.PerformClick()
+        m.ed_LastName.Text = "Muster"
+        m.ed_FirstName.Text = "Max"
+        m.TextBox_DOB.Text = "02.03.1961"
+        m.ed_ID.Text = "ID42"
+        m.btn_SavePatient.PerformClick()
+        Application.DoEvents()
+        Assert.Equal(1, m.DataGridView_Patients.Rows.Count)
+    End Sub
+
+    ''' <summary>The patient list as it stands after the start.</summary>
+    Public Shared Sub ListHasMuster(main As Form)
+        Dim m = CType(main, Program)
+        Assert.Equal("Muster", m.DataGridView_Patients.Rows(0).Cells("LastName").Value)
     End Sub
 
 End Class

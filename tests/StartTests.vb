@@ -13,4 +13,13 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FirstStartRebuildsTheDatabaseFromThePatientFiles()
+        Using run As New ProgramRun
+            run.Start("NewPatient")
+            File.Delete(run.FilePath("catalog.mdb"))
+            run.Start("ListHasMuster")
+        End Using
+    End Sub
+
 End Class
