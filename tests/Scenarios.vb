@@ -3,7 +3,7 @@ Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 
 ''' <summary>What a user does in the main window; each runs inside the program (Launcher).</summary>
-Public Class Scenarios
+Partial Public Class Scenarios
 
     Public Shared Sub Nothing_(main As Form)
     End Sub
