@@ -54,6 +54,8 @@ Public Module Launcher
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Not f.Modal OrElse m_seen.Contains(f) Then Continue For
             m_seen.Add(f)
+            ' A dialog shown again (a default instance) is answered again.
+            AddHandler f.FormClosed, Sub() m_seen.Remove(f)
             Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If text IsNot Nothing Then
                 File.AppendAllText("messages.txt", CStr(text.GetValue(f)) & Environment.NewLine)

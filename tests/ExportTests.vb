@@ -1,0 +1,50 @@
+Imports System.IO
+Imports System.Text
+Imports Xunit
+
+''' <summary>J23 export dialog, e-mail, J24 Minetia export.</summary>
+Public Class ExportTests
+
+    ''' <summary>
+    ''' Makes the patient Muster through the program and gives it one topography examination with
+    ''' its bitmap, as a device program leaves them in the patient file and the bitmap folder.
+    ''' </summary>
+    Private Shared Sub MakePatientWithExam(run As ProgramRun)
+        run.Start("NewPatient")
+        Dim sFile As String = Directory.GetFiles(run.Folder, "*.UDM", SearchOption.AllDirectories).Single()
+        Dim exam(255) As Byte
+        exam(6) = 1            ' pages
+        exam(9) = 10           ' device: topography
+        exam(10) = 1           ' eye
+        exam(11) = 14 : exam(12) = 3 : exam(13) = 24   ' 14.03.2024
+        exam(28) = 10 : exam(29) = 20 : exam(30) = 30  ' 10:20:30
+        Dim sBmp As String = "TOPO0001.BMP"
+        exam(31) = CByte(sBmp.Length)
+        Encoding.ASCII.GetBytes(sBmp).CopyTo(exam, 32)
+        Using fs As New FileStream(sFile, FileMode.Append)
+            fs.Write(exam, 0, exam.Length)
+        End Using
+        Dim sBmpFolder As String = Path.ChangeExtension(Path.GetDirectoryName(sFile), ".BMP")
+        File.WriteAllBytes(Path.Combine(sBmpFolder, sBmp), Encoding.ASCII.GetBytes("BM bitmap of the examination"))
+    End Sub
+
+    <Fact>
+    Public Sub ExportToFolderAnonymousAndToOneU12File()
+        Using run As New ProgramRun
+            MakePatientWithExam(run)
+            run.Start("ExportFolderAndOneFile")
+            Dim sExport As String = run.FilePath("export")
+            Dim sDat As String = Directory.GetFiles(Path.Combine(sExport, "TOPO.DAT")).Single()
+            Dim sText As String = Encoding.ASCII.GetString(File.ReadAllBytes(sDat))
+            Assert.Contains("000000_Patient", sText)
+            Assert.Contains("Anonymous", sText)
+            Assert.DoesNotContain("Muster", sText)
+            Assert.Single(Directory.GetFiles(Path.Combine(sExport, "TOPO.BMP")))
+            Dim sU12 As String = Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(sExport, "one.U12")))
+            Assert.StartsWith("2" & vbLf & "TOPO.DAT\", sU12.Replace(vbCr, ""))
+            Assert.Contains("Muster", sU12)
+            Assert.Contains("BM bitmap of the examination", sU12)
+        End Using
+    End Sub
+
+End Class
