@@ -5,6 +5,8 @@ Imports Xunit
 ''' <summary>J23 export dialog, e-mail, J24 Minetia export.</summary>
 Public Class ExportTests
 
+    Private Shared ReadOnly BuildFolder As String = Path.GetDirectoryName(New Uri(GetType(ExportTests).Assembly.CodeBase).LocalPath)
+
     ''' <summary>
     ''' Makes the patient Muster through the program and gives it one topography examination with
     ''' its bitmap, as a device program leaves them in the patient file and the bitmap folder.
@@ -44,6 +46,38 @@ Public Class ExportTests
             Assert.StartsWith("2" & vbLf & "TOPO.DAT\", sU12.Replace(vbCr, ""))
             Assert.Contains("Muster", sU12)
             Assert.Contains("BM bitmap of the examination", sU12)
+        End Using
+    End Sub
+
+    ' The stand-in mail server (stubs/SmtpServer) for one test, storing into mails/.
+    Private Shared Function StartSmtpServer(run As ProgramRun) As Process
+        Dim server As Process = Process.Start(New ProcessStartInfo("mono", "SmtpServer.exe """ & run.FilePath("mails") & """ 90 pdm secret") With {
+            .WorkingDirectory = BuildFolder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True})
+        Assert.StartsWith("SmtpServer: listening", server.StandardOutput.ReadLine())
+        Return server
+    End Function
+
+    <Fact>
+    Public Sub MailFromTheExportStopsAtTheLicenceAndSendsByMapiAndSmtp()
+        Using run As New ProgramRun
+            MakePatientWithExam(run)
+            File.Copy(Path.Combine(BuildFolder, "ocu32ext.exe"), run.FilePath("ocu32ext.exe"))
+            Dim server As Process = StartSmtpServer(run)
+            Try
+                run.Start("ExportByMail")
+            Finally
+                server.StandardInput.WriteLine("stop")
+                If Not server.WaitForExit(10000) Then server.Kill()
+            End Try
+            Dim sU12 As String = Directory.GetFiles(run.FilePath("tmp_file"), "*.U12").Single()
+            Dim sOutbox As String = Directory.GetDirectories(run.FilePath("outbox")).Single()
+            Dim sMessage As String = File.ReadAllText(Path.Combine(sOutbox, "message.txt"))
+            Assert.Contains("Muster, Max", sMessage)
+            Assert.Equal(File.ReadAllBytes(sU12), File.ReadAllBytes(Path.Combine(sOutbox, Path.GetFileName(sU12))))
+            Dim sMail As String = File.ReadAllText(Directory.GetFiles(run.FilePath("mails"), "*.eml").Single())
+            Assert.Contains("To: doctor@localhost", sMail)
+            Assert.Contains("Muster, Max", sMail)
+            Assert.Contains("filename=" & Path.GetFileName(sU12), sMail)
         End Using
     End Sub
 

@@ -3,7 +3,8 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 Imports ExportDialog = PatientDataManagement.Export
-Imports Settings = PatientDataManagement.Main
+Imports PdmMain = PatientDataManagement.Main
+Imports MailFormat = PatientDataManagement.Mail.Format
 
 ''' <summary>Export and e-mail (issue 8). The patient Muster with one examination is there already.</summary>
 Partial Public Class Scenarios
@@ -44,6 +45,42 @@ Partial Public Class Scenarios
                                 d.OK_Button.PerformClick()
                             End Sub
         m.btn_Export.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' E-mail from the export dialog (MAPI format): it stops where the zip library refuses.
+    ''' Behind that check, ExportToEmail sends the U12 it left in the temp folder by MAPI
+    ''' (ocu32ext.exe) and by SMTP (EmailDialog, to doctor@localhost), and both report success.
+    ''' </summary>
+    Public Shared Sub ExportByMail(main As Form)
+        Dim m = CType(main, Program)
+        PdmMain.GLB_Settings.bEmailFormat = MailFormat.MAPI
+        SelectPatientWithExams(m)
+        Dim dialog As ExportDialog = Nothing
+        Launcher.OnDialog = Sub(f)
+                                dialog = CType(f, ExportDialog)
+                                dialog.RadioButton_Email.PerformClick()
+                                ' Under Mono an exception from a user's click ends the program;
+                                ' from this timer it comes here, and the dialog is cancelled.
+                                Dim ex = Assert.Throws(Of System.ComponentModel.LicenseException)(Sub() dialog.OK_Button.PerformClick())
+                                Assert.Contains("not licensed", ex.Message)
+                                dialog.DialogResult = DialogResult.Cancel
+                            End Sub
+        m.btn_Export.PerformClick()
+
+        Dim sFile As String = Path.GetFullPath(Directory.GetFiles("tmp_file", "*.U12").Single())
+        Assert.True(dialog.ExportToEmail(sFile), "MAPI")
+        PdmMain.GLB_Settings.bEmailFormat = MailFormat.SMTP
+        PdmMain.GLB_Settings.sEmailSMTPServer = "127.0.0.1"
+        PdmMain.GLB_Settings.sEmailSMTPFrom = "pdm@localhost"
+        PdmMain.GLB_Settings.sEmailSMTPUser = "pdm"
+        PdmMain.GLB_Settings.sEmailSMTPPwd = "secret"
+        Launcher.OnDialog = Sub(f)
+                                Dim d = CType(f, Global.PatientDataManagement.EmailDialog)
+                                d.ComboBox_To.Text = "doctor@localhost"
+                                d.OK_Button.PerformClick()
+                            End Sub
+        Assert.True(dialog.ExportToEmail(sFile), "SMTP")
     End Sub
 
 End Class
