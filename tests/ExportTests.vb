@@ -81,4 +81,16 @@ Public Class ExportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MinetiaExportWritesAnonymousU12AndStopsAtTheLicence()
+        Using run As New ProgramRun
+            MakePatientWithExam(run)
+            run.Start("ExportMinetia")
+            Dim sU12 As String = Encoding.ASCII.GetString(File.ReadAllBytes(Directory.GetFiles(run.FilePath("minetia"), "*.U12").Single()))
+            Assert.StartsWith("2" & vbLf & "TOPO.DAT\", sU12.Replace(vbCr, ""))
+            Assert.Contains("000000_Patient", sU12)
+            Assert.DoesNotContain("Muster", sU12)
+        End Using
+    End Sub
+
 End Class

@@ -83,4 +83,26 @@ Partial Public Class Scenarios
         Assert.True(dialog.ExportToEmail(sFile), "SMTP")
     End Sub
 
+    ''' <summary>
+    ''' With the Minetia settings made (in memory, as the settings dialog leaves them) and the
+    ''' window laid out anew, the Minetia export writes its U12 file, then stops where the zip
+    ''' library refuses.
+    ''' </summary>
+    Public Shared Sub ExportMinetia(main As Form)
+        Dim m = CType(main, Program)
+        Directory.CreateDirectory("minetia")
+        With PdmMain.GLB_Settings
+            .boolMinetiaAktiv = True
+            .sMinetiaEmailSender = "pdm@localhost"
+            .sMinetiaKundenNummer = "1234567"
+            .sMinetiaExportFolder = Path.GetFullPath("minetia")
+            .boolMinetiaAnonymizeData = True
+        End With
+        m.Width += 1
+        SelectPatientWithExams(m)
+        Assert.True(m.btn_ExportMinetia.Visible)
+        Dim ex = Assert.Throws(Of System.ComponentModel.LicenseException)(Sub() m.btn_ExportMinetia.PerformClick())
+        Assert.Contains("not licensed", ex.Message)
+    End Sub
+
 End Class
