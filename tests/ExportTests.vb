@@ -58,7 +58,7 @@ Public Class ExportTests
     End Function
 
     <Fact>
-    Public Sub MailFromTheExportStopsAtTheLicenceAndSendsByMapiAndSmtp()
+    Public Sub MailFromTheExportAndCtrlClickStopAtTheLicenceAndSendByMapiAndSmtp()
         Using run As New ProgramRun
             MakePatientWithExam(run)
             File.Copy(Path.Combine(BuildFolder, "ocu32ext.exe"), run.FilePath("ocu32ext.exe"))
@@ -70,10 +70,13 @@ Public Class ExportTests
                 If Not server.WaitForExit(10000) Then server.Kill()
             End Try
             Dim sU12 As String = Directory.GetFiles(run.FilePath("tmp_file"), "*.U12").Single()
-            Dim sOutbox As String = Directory.GetDirectories(run.FilePath("outbox")).Single()
-            Dim sMessage As String = File.ReadAllText(Path.Combine(sOutbox, "message.txt"))
-            Assert.Contains("Muster, Max", sMessage)
-            Assert.Equal(File.ReadAllBytes(sU12), File.ReadAllBytes(Path.Combine(sOutbox, Path.GetFileName(sU12))))
+            Dim sOutboxes() As String = Directory.GetDirectories(run.FilePath("outbox")).OrderBy(Function(s) s).ToArray()
+            Assert.Equal(2, sOutboxes.Length)
+            Assert.Contains("Muster, Max", File.ReadAllText(Path.Combine(sOutboxes(0), "message.txt")))
+            Assert.Contains("following files:" & vbCrLf & vbCrLf & sU12, File.ReadAllText(Path.Combine(sOutboxes(1), "message.txt")))
+            For Each sOutbox In sOutboxes
+                Assert.Equal(File.ReadAllBytes(sU12), File.ReadAllBytes(Path.Combine(sOutbox, Path.GetFileName(sU12))))
+            Next
             Dim sMail As String = File.ReadAllText(Directory.GetFiles(run.FilePath("mails"), "*.eml").Single())
             Assert.Contains("To: doctor@localhost", sMail)
             Assert.Contains("Muster, Max", sMail)
