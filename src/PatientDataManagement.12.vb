@@ -169,6 +169,10 @@ Partial Public Class PatientDataManagement
         StartDevice(iButton2Device(9), True, -1, 0, False, False, Nothing)
     End Sub
 
+    Private Sub Button_CancelCallAll_Click(sender As Object, e As EventArgs) Handles Button_CancelCallAll.Click
+        GLB_boolCancelCallAll = True
+    End Sub
+
     Private Sub Button_Backup_Click(sender As Object, e As EventArgs) Handles Button_Backup.Click
         Dim row_index As Integer
         Dim sFiles() As String

@@ -1,0 +1,51 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>Devices and the programs that call this one: J12 to J17.</summary>
+Public Class DeviceTests
+
+    ''' <summary>go.xml with device 3 ("Topo") run by the device stand-in in dev/, and more
+    ''' settings. Written as GO.XML too: ReadIniFile tests for go.xml but opens GO.XML.</summary>
+    Friend Shared Sub SetDevice(run As ProgramRun, Optional sMore As String = "")
+        Dim sDev As String = run.FilePath("dev")
+        Directory.CreateDirectory(sDev)
+        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(DeviceTests).Assembly.CodeBase).LocalPath)
+        File.Copy(Path.Combine(sBuild, "Device.exe"), Path.Combine(sDev, "Device.exe"))
+        Dim sXml As String = "<configuration><Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "/Device.exe</ProgramFile><DataPath>" & sDev &
+            "</DataPath><CommandlineParameter>DEVICE=3</CommandlineParameter></Device3>" & sMore & "</configuration>"
+        File.WriteAllText(run.FilePath("go.xml"), sXml)
+        File.WriteAllText(run.FilePath("GO.XML"), sXml)
+    End Sub
+
+    ''' <summary>Rows of a table in catalog.mdb (an SQLite file here).</summary>
+    Friend Shared Function Count(run As ProgramRun, sTable As String) As Integer
+        Dim info As New ProcessStartInfo("sqlite3", "catalog.mdb ""SELECT COUNT(*) FROM " & sTable & """") With {
+            .WorkingDirectory = run.Folder, .UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(info)
+            Return CInt(p.StandardOutput.ReadToEnd().Trim())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub DeviceRunMergesItsNewExaminationIntoFileTableAndList()
+        Using run As New ProgramRun
+            SetDevice(run)
+            run.Start("StartDeviceThreeWays")
+            Assert.Equal(3, Count(run, "tblExamination"))
+            Assert.Contains("patient viewed", run.AuditLog())
+            Assert.Contains("examination viewed", run.AuditLog())
+            Assert.False(File.Exists(run.FilePath("dev/temp_pat.dat")))
+            Assert.Equal("3", File.ReadAllLines(run.FilePath("dev/GO_CALL.NFO"))(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CallAllStopsAfterThePatientRunningWhenQuitIsPressed()
+        Using run As New ProgramRun
+            SetDevice(run)
+            run.Start("CallAllCancelled")
+            Assert.Single(Text.RegularExpressions.Regex.Matches(run.AuditLog(), "examinations created"))
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,63 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports Program = PatientDataManagement.PatientDataManagement
+
+''' <summary>Devices and the programs that call this one (issue 5).</summary>
+Partial Public Class Scenarios
+
+    Private Shared Sub AddPatient(m As Program, sLast As String, sFirst As String, sDOB As String, sID As String)
+        m.btn_NewPatient.PerformClick()
+        m.ed_LastName.Text = sLast
+        m.ed_FirstName.Text = sFirst
+        m.TextBox_DOB.Text = sDOB
+        m.ed_ID.Text = sID
+        m.btn_SavePatient.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Lets the program work until the condition holds (at most 30 s).</summary>
+    Private Shared Sub WaitFor(condition As Func(Of Boolean))
+        Dim sw = Stopwatch.StartNew()
+        While Not condition() AndAlso sw.ElapsedMilliseconds < 30000
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(condition())
+    End Sub
+
+    ''' <summary>Raises a control's event as the user's input does (OnKeyUp, OnDoubleClick...).</summary>
+    Private Shared Sub Raise(c As Control, sOn As String, e As EventArgs)
+        GetType(Control).GetMethod(sOn, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
+    ''' <summary>Device button, then with the examination selected, then a double-click on the patient.</summary>
+    Public Shared Sub StartDeviceThreeWays(main As Form)
+        Dim m = CType(main, Program)
+        AddPatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        m.btn_Device1.PerformClick()
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
+        Assert.Equal("Topo", m.DataGridView_ExaminationList.Rows(0).Cells("Device").Value)
+        m.DataGridView_ExaminationList.Rows(0).Selected = True
+        m.btn_Device1.PerformClick()
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 2 AndAlso m.Enabled)
+        Raise(m.DataGridView_Patients, "OnDoubleClick", EventArgs.Empty)
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 3 AndAlso m.Enabled)
+    End Sub
+
+    ''' <summary>F11 on two patients, the quit button pressed as soon as it shows.</summary>
+    Public Shared Sub CallAllCancelled(main As Form)
+        Dim m = CType(main, Program)
+        AddPatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        AddPatient(m, "Beispiel", "Eva", "04.05.1970", "ID43")
+        Launcher.OnDialog = Sub(f) f.AcceptButton.PerformClick()
+        Dim quit As New Timer With {.Interval = 50}
+        AddHandler quit.Tick, Sub()
+                                  If m.Panel_StartDevice.Visible Then m.Button_CancelCallAll.PerformClick() : quit.Stop()
+                              End Sub
+        quit.Start()
+        Raise(m.DataGridView_Patients, "OnKeyUp", New KeyEventArgs(Keys.F11))
+        Assert.False(m.Panel_StartDevice.Visible)
+    End Sub
+
+End Class
