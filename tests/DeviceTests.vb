@@ -48,4 +48,15 @@ Public Class DeviceTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub GdtOrderSelectsOrCreatesThePatientAndStartsTheDevice()
+        Using run As New ProgramRun
+            Directory.CreateDirectory(run.FilePath("gdt"))
+            SetDevice(run, "<Interfaces><GDTinputPath>" & run.FilePath("gdt") & "</GDTinputPath><GDTenabled>True</GDTenabled></Interfaces>")
+            run.Start("GdtInbox")
+            Assert.Equal(2, Count(run, "tblPatient"))
+            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(run.AuditLog(), "examinations created").Count)
+        End Using
+    End Sub
+
 End Class

@@ -60,4 +60,24 @@ Partial Public Class Scenarios
         Assert.False(m.Panel_StartDevice.Visible)
     End Sub
 
+    ''' <summary>A GDT order (record 6302, version 2.10) asking to start device 3.</summary>
+    Private Shared Sub DropGdt(sLast As String, sFirst As String, sDOB As String, sID As String)
+        Dim sText As String = ""
+        For Each sField In {"80006302", "921802.10", "3000" & sID, "3101" & sLast, "3102" & sFirst, "3103" & sDOB, "6330DeviceToStart", "63313"}
+            sText &= (sField.Length + 5).ToString("000") & sField & vbCrLf
+        Next
+        IO.File.WriteAllText(IO.Path.Combine("gdt", sID & ".GDT"), sText)
+    End Sub
+
+    ''' <summary>GDT orders for a known and a new patient dropped into the inbox.</summary>
+    Public Shared Sub GdtInbox(main As Form)
+        Dim m = CType(main, Program)
+        AddPatient(m, "Muster", "Max", "03.03.1961", "ID42")
+        DropGdt("Muster", "Max", "03031961", "ID42")
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
+        DropGdt("Neu", "Nina", "24121980", "ID77")
+        WaitFor(Function() m.DataGridView_Patients.Rows.Count = 2 AndAlso m.ed_LastName.Text = "Neu" AndAlso m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
+        Assert.Empty(IO.Directory.GetFiles("gdt"))
+    End Sub
+
 End Class
