@@ -59,4 +59,19 @@ Public Class DeviceTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Hl7OrderCreatesThePatientAndIsAnswered()
+        Using run As New ProgramRun
+            Directory.CreateDirectory(run.FilePath("hl7in"))
+            Directory.CreateDirectory(run.FilePath("hl7out"))
+            SetDevice(run, "<Interfaces><HL7inputPath>" & run.FilePath("hl7in") & "</HL7inputPath><HL7outputPath>" & run.FilePath("hl7out") &
+                      "</HL7outputPath><HL7enabled>True</HL7enabled></Interfaces>")
+            run.Start("Hl7Inbox")
+            Assert.Equal(1, Count(run, "tblPatient"))
+            Dim replies As String() = Directory.GetFiles(run.FilePath("hl7out"))
+            Assert.Single(replies)
+            Assert.Contains("|ORU^R01|CTRL2|P|2.3|", File.ReadAllText(replies(0)))
+        End Using
+    End Sub
+
 End Class

@@ -60,6 +60,22 @@ Partial Public Class Scenarios
         Assert.False(m.Panel_StartDevice.Visible)
     End Sub
 
+    ''' <summary>An order message for the receiving application named, dropped into the HL7 inbox.</summary>
+    Private Shared Sub DropHl7(sName As String, sReceiver As String)
+        IO.File.WriteAllText(IO.Path.Combine("hl7in", sName & ".hl7"), "MSH|^~\&|RIS|CLINIC|PDM|" & sReceiver & "|20240101120000||ORM^O01|CTRL" & sName & "|P|2.3|" & vbCr &
+                             "PID|1||ID88||Order^Olga^||19750606|F|" & vbCr)
+        WaitFor(Function() IO.Directory.GetFiles("hl7in").Length = 0)
+    End Sub
+
+    ''' <summary>An order for another application (rejected), then one for this program.</summary>
+    Public Shared Sub Hl7Inbox(main As Form)
+        Dim m = CType(main, Program)
+        DropHl7("1", "OTHER")
+        Assert.Equal(0, m.DataGridView_Patients.Rows.Count)
+        DropHl7("2", Global.PatientDataManagement.Devices.OEM_VENDORNAME)
+        Assert.Equal("Order", m.DataGridView_Patients.SelectedRows(0).Cells("LastName").Value)
+    End Sub
+
     ''' <summary>A GDT order (record 6302, version 2.10) asking to start device 3.</summary>
     Private Shared Sub DropGdt(sLast As String, sFirst As String, sDOB As String, sID As String)
         Dim sText As String = ""
