@@ -6,7 +6,9 @@ Imports System.Windows.Forms
 ''' Starts the program as its users do, from a program folder holding its exe and this one
 ''' (ProgramRun copies both there): Main runs with the given arguments, and once the main
 ''' window is up and idle the named scenario (Scenarios) runs in it and closes it.
-''' Arguments: scenario name, then the program's own arguments. Exit code 0 when all went well.
+''' The scenario's name comes in the environment variable PDM_SCENARIO, so that the command line
+''' holds only the program's own arguments (the program reads Environment.CommandLine).
+''' Exit code 0 when all went well.
 ''' Message boxes are answered with their first button and their text is kept in messages.txt;
 ''' other dialogs go to OnDialog, which a scenario sets.
 ''' </summary>
@@ -19,7 +21,7 @@ Public Module Launcher
     Private ReadOnly m_seen As New HashSet(Of Form)
 
     Public Function Main(args() As String) As Integer
-        m_sScenario = args(0)
+        m_sScenario = Environment.GetEnvironmentVariable("PDM_SCENARIO")
         Dim program As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PatientDataManagement.exe"))
         AddHandler Application.Idle, AddressOf OnIdle
         Dim answer As New Timer With {.Interval = 200}

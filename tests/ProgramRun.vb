@@ -32,9 +32,10 @@ Public Class ProgramRun
 
     ''' <summary>Starts the program with these arguments and runs the scenario in its main window.</summary>
     Public Sub Start(sScenario As String, ParamArray args() As String)
-        Dim info As New ProcessStartInfo("mono", "--debug PatientDataManagement.Tests.exe " & sScenario & " " & String.Join(" ", args)) With {
+        Dim info As New ProcessStartInfo("mono", "--debug PatientDataManagement.Tests.exe " & String.Join(" ", args)) With {
             .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardError = True}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("PDM_SCENARIO") = sScenario
         Using p As Process = Process.Start(info)
             Dim sError As String = p.StandardError.ReadToEnd()
             If Not p.WaitForExit(120000) Then
