@@ -74,4 +74,39 @@ Public Class DeviceTests
         End Using
     End Sub
 
+    ''' <summary>Runs the program where it ends itself inside Load (default.pat naming a device,
+    ''' :DOBACKUP, :RESTORE). Mono's Application.Run then shows the form that Application.Exit has
+    ''' disposed (ObjectDisposedException); the program's work is done by then.</summary>
+    Private Shared Sub RunEndingInLoad(run As ProgramRun, ParamArray args() As String)
+        Dim ex As Exception = Record.Exception(Sub() run.Start("Nothing_", args))
+        If ex IsNot Nothing Then Assert.Contains("ObjectDisposedException", ex.Message)
+    End Sub
+
+    ''' <summary>default.pat for Default, Dora beside the exe, a start, and the answer in return.pat.</summary>
+    Private Shared Function DefaultPat(run As ProgramRun, iDevice As Integer, Optional sCommand As String = "", Optional sArgs As String = "") As String
+        File.WriteAllText(run.FilePath("default.pat"), String.Join(vbCrLf, {"Default", "Dora", "05061955", "ID55", iDevice.ToString, "", "", "", "", "", "", "F", "", sCommand, sArgs}) & vbCrLf)
+        File.Delete(run.FilePath("return.pat"))
+        RunEndingInLoad(run)
+        Assert.False(File.Exists(run.FilePath("default.pat")))
+        Return File.ReadAllText(run.FilePath("return.pat"))
+    End Function
+
+    <Fact>
+    Public Sub DefaultPatStartsTheDeviceAndItsCommandsAnswerInReturnPat()
+        Using run As New ProgramRun
+            SetDevice(run)
+            Dim sLines As String() = DefaultPat(run, 3).Split({vbLf}, StringSplitOptions.None)
+            Assert.Equal("Lastname=Default, Firstname=Dora, ID=ID55, DOB=05.06.1955", sLines(0).TrimEnd())
+            Assert.Contains(" Device=003 ", sLines(1))
+            Dim sExam As String = sLines(1).Split(" "c)(0)
+            Dim sSlot As String = "x" & sExam.Replace("_", " ") & "   "
+            Assert.Contains("Result[SYNC]=OK", DefaultPat(run, 0, "SYNC"))
+            Assert.Contains("Result[EXPORT_U12]=OK, " & sExam, DefaultPat(run, 3, "EXPORT_U12=" & run.FilePath("out.U12"), sSlot))
+            Assert.True(File.Exists(run.FilePath("out.U12")))
+            Assert.Contains("Result[DELETE_EXAMS]=OK; 1 EXAMS DELETED", DefaultPat(run, 3, "DELETE_EXAMS", sSlot))
+            Assert.Contains("Result[DELETE_PAT]=OK", DefaultPat(run, 3, "DELETE_PAT"))
+            Assert.Equal(0, Count(run, "tblPatient"))
+        End Using
+    End Sub
+
 End Class
