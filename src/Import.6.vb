@@ -298,7 +298,7 @@ Partial Public Class Import
         If Strings.Right(sPath.ToUpper(), 8) = "TOPO.DAT" Then
             sDir = sPath
         Else
-            sDir = sPath & "\topo.dat"
+            sDir = sPath & "\TOPO.DAT"
         End If
         sPath = sDir
         DirInfo = New System.IO.DirectoryInfo(sDir)

@@ -77,8 +77,8 @@ Public Class DeviceTests
     ''' <summary>Runs the program where it ends itself inside Load (default.pat naming a device,
     ''' :DOBACKUP, :RESTORE). Mono's Application.Run then shows the form that Application.Exit has
     ''' disposed (ObjectDisposedException); the program's work is done by then.</summary>
-    Private Shared Sub RunEndingInLoad(run As ProgramRun, ParamArray args() As String)
-        Dim ex As Exception = Record.Exception(Sub() run.Start("Nothing_", args))
+    Private Shared Sub RunEndingInLoad(run As ProgramRun, sScenario As String, ParamArray args() As String)
+        Dim ex As Exception = Record.Exception(Sub() run.Start(sScenario, args))
         If ex IsNot Nothing Then Assert.Contains("ObjectDisposedException", ex.Message)
     End Sub
 
@@ -86,7 +86,7 @@ Public Class DeviceTests
     Private Shared Function DefaultPat(run As ProgramRun, iDevice As Integer, Optional sCommand As String = "", Optional sArgs As String = "") As String
         File.WriteAllText(run.FilePath("default.pat"), String.Join(vbCrLf, {"Default", "Dora", "05061955", "ID55", iDevice.ToString, "", "", "", "", "", "", "F", "", sCommand, sArgs}) & vbCrLf)
         File.Delete(run.FilePath("return.pat"))
-        RunEndingInLoad(run)
+        RunEndingInLoad(run, "Nothing_")
         Assert.False(File.Exists(run.FilePath("default.pat")))
         Return File.ReadAllText(run.FilePath("return.pat"))
     End Function
@@ -106,6 +106,29 @@ Public Class DeviceTests
             Assert.Contains("Result[DELETE_EXAMS]=OK; 1 EXAMS DELETED", DefaultPat(run, 3, "DELETE_EXAMS", sSlot))
             Assert.Contains("Result[DELETE_PAT]=OK", DefaultPat(run, 3, "DELETE_PAT"))
             Assert.Equal(0, Count(run, "tblPatient"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommandLineScansDevicesBacksUpAndRestores()
+        Using run As New ProgramRun, restored As New ProgramRun
+            SetDevice(run, "<Device4><ProgramFile>" & run.FilePath("dev") & "/Missing.exe</ProgramFile><DataPath>" & run.FilePath("dev") &
+                      "</DataPath></Device4><ImportExport><BackupFolder>" & run.FilePath("backup") & "</BackupFolder></ImportExport>")
+            For Each sName In {"go.xml", "GO.XML"}
+                File.WriteAllText(run.FilePath(sName), File.ReadAllText(run.FilePath(sName)).Replace("<Enabled>True", "<Enabled>False"))
+            Next
+            run.Start("Nothing_", ":SCAN_DEVICES")
+            Dim sSettings As String = File.ReadAllText(run.FilePath("go.xml"))
+            Assert.Matches("<Device3>\s*<Enabled>True<", sSettings)
+            Assert.Matches("<Device4>\s*<Enabled>False<", sSettings)
+
+            run.Start("NewPatient")
+            Directory.CreateDirectory(run.FilePath("backup"))
+            RunEndingInLoad(run, "Nothing_", ":DOBACKUP")
+            Assert.True(File.Exists(run.FilePath("backup/TOPO.DAT/MUSTERMA.UDM")))
+
+            RunEndingInLoad(restored, "ImportOnStart", ":RESTORE", run.FilePath("backup"))
+            Assert.Equal(1, Count(restored, "tblPatient"))
         End Using
     End Sub
 

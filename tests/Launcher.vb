@@ -27,6 +27,10 @@ Public Module Launcher
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, AddressOf AnswerDialogs
         answer.Start()
+        ' A Sub named <scenario>_Before runs before the program starts, to answer the dialogs its
+        ' start shows before the main window (OnDialog).
+        Dim before As MethodInfo = GetType(Scenarios).GetMethod(m_sScenario & "_Before")
+        If before IsNot Nothing Then before.Invoke(Nothing, Nothing)
         Try
             program.EntryPoint.Invoke(Nothing, Nothing)
         Catch ex As Exception

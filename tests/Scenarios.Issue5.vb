@@ -76,6 +76,22 @@ Partial Public Class Scenarios
         Assert.Equal("Order", m.DataGridView_Patients.SelectedRows(0).Cells("LastName").Value)
     End Sub
 
+    ''' <summary>OK in the Import dialog that :RESTORE and a U12 argument show at the start, once it
+    ''' lists the patients (it is shown while it still reads them).</summary>
+    Public Shared Sub ImportOnStart_Before()
+        Launcher.OnDialog = Sub(f)
+                                Dim import = CType(f, Global.PatientDataManagement.Import)
+                                Dim ok As New Timer With {.Interval = 100}
+                                AddHandler ok.Tick, Sub()
+                                                        If import.DataGridView_PatientList.Rows.Count > 0 Then ok.Stop() : import.OK_Button.PerformClick()
+                                                    End Sub
+                                ok.Start()
+                            End Sub
+    End Sub
+
+    Public Shared Sub ImportOnStart(main As Form)
+    End Sub
+
     ''' <summary>A GDT order (record 6302, version 2.10) asking to start device 3.</summary>
     Private Shared Sub DropGdt(sLast As String, sFirst As String, sDOB As String, sID As String)
         Dim sText As String = ""
