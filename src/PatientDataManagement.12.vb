@@ -192,6 +192,32 @@ Partial Public Class PatientDataManagement
         ResetDataBinding("")
     End Sub
 
+    Private Sub Button_CheckMWL_Click(sender As Object, e As EventArgs) Handles Button_CheckMWL.Click
+        Dim GDT As New GDTsatz
+        Dim i As Integer
+        GLB_MWL.sExePath = sExePath
+        If GLB_MWL.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            GDT.sNachname = GLB_MWL.Patient.sLastName
+            GDT.sVorname = GLB_MWL.Patient.sFirstName
+            GDT.dDOB = GLB_MWL.Patient.dDOB
+            GDT.sPatID = GLB_MWL.Patient.sID
+            GDT.bGeschlecht = GLB_MWL.Patient.bSex
+            GDT.iCodePage = GLB_MWL.Patient.iCodePage
+            AddMWLPatient(GDT)
+            ' Written after the patient is selected, which would delete it; StartDevice hands it
+            ' to the device as MWLDCM.nfo.
+            File.WriteAllText(sExePath & "\MWLDCMGO.nfo", GLB_MWL.Patient.sMWLRawInfo)
+            If GLB_Settings.boolMWLstartScheduledAETitle Then
+                For i = 1 To Devices.iDevicesCount
+                    If GLB_Settings.Devices.aDevices(i).bEnabled And GLB_Settings.Devices.aDevices(i).sAETitle = GLB_MWL.Patient.sScheduledStationAETitle Then
+                        StartDevice(i, False, -1, 0, False, True, GDT)
+                        Exit For
+                    End If
+                Next i
+            End If
+        End If
+    End Sub
+
 
     Private Sub btn_Import_Click(sender As Object, e As EventArgs) Handles btn_Import.Click
         Dim objImportDialog As Import
