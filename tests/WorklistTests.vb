@@ -43,23 +43,18 @@ Public Class WorklistTests
     End Function
 
     ''' <summary>The dcmtk folder beside the exe leads to Debian's findscu (the program asks for
-    ''' both DCMTK and dcmtk); go.xml: worklist on, the query at 127.0.0.1, device 3 (the device
-    ''' stand-in) for station AE title TOPO, started by the worklist.</summary>
+    ''' both DCMTK and dcmtk); go.xml: device 3 (DeviceTests.SetDevice) for station AE title TOPO,
+    ''' its ProgramFile given again with a backslash so that the program finds its folder, started
+    ''' by the worklist, and the query at 127.0.0.1.</summary>
     Private Shared Sub SetWorklist(run As ProgramRun, iPort As Integer)
         Directory.CreateDirectory(run.FilePath("dcmtk"))
         Tool("ln", "-s /usr/bin/findscu findscu.exe", run.FilePath("dcmtk"))
         Tool("ln", "-s dcmtk DCMTK", run.Folder)
-        Dim sDev As String = run.FilePath("dev")
-        Directory.CreateDirectory(sDev)
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Device.exe"), Path.Combine(sDev, "Device.exe"))
-        Dim sXml As String = "<configuration><Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "\Device.exe</ProgramFile><DataPath>" & sDev &
-            "</DataPath><CommandlineParameter>DEVICE=3</CommandlineParameter><AETitle>TOPO</AETitle></Device3>" &
+        DeviceTests.SetDevice(run, "<Device3><ProgramFile>" & run.FilePath("dev") & "\Device.exe</ProgramFile><AETitle>TOPO</AETitle></Device3>" &
             "<Interfaces><MWLstartScheduledAETitle>True</MWLstartScheduledAETitle></Interfaces><DCMTK><MWLenabled>True</MWLenabled>" &
             "<findscuArguments>-W 127.0.0.1 " & iPort & " -aec MWL_SERVER -aet PDM -k ScheduledProcedureStepSequence[0].Modality=OT " &
             "-k ScheduledProcedureStepSequence[0].ScheduledStationAETitle=TOPO -k SpecificCharacterSet -k PatientsBirthDate -k PatientsSex " &
-            "-k ScheduledProcedureStepSequence</findscuArguments></DCMTK></configuration>"
-        File.WriteAllText(run.FilePath("go.xml"), sXml)
-        File.WriteAllText(run.FilePath("GO.XML"), sXml)
+            "-k ScheduledProcedureStepSequence</findscuArguments></DCMTK>")
     End Sub
 
     <Fact>
