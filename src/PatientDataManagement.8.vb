@@ -73,7 +73,7 @@ Partial Public Class PatientDataManagement
         Next
 
         If CheckBox_ExtendedSearch.Checked = True Then
-            For iTmp = 0 To 5
+            For iTmp = 0 To EXCOL_Result
                 If GLB_Settings.myExaminationViewItems(iTmp).boolVisible = True Then
                     fr_Patient.Height += (btn_NewPatient.Font.Height + 10 + 5)
                 End If
@@ -314,7 +314,7 @@ Partial Public Class PatientDataManagement
         Next
 
         If CheckBox_ExtendedSearch.Checked = True Then
-            For iNoOfElements = 0 To 5
+            For iNoOfElements = 0 To EXCOL_Result
                 If GLB_Settings.myExaminationViewItems(iNoOfElements).boolVisible Then
                     iTop = iTop + 25
                     Select Case iNoOfElements
