@@ -848,6 +848,7 @@ Partial Class PatientDataManagement
         '
         Me.DataGridView_Patients.AllowDrop = True
         Me.DataGridView_Patients.AllowUserToAddRows = False
+        Me.DataGridView_Patients.AllowUserToDeleteRows = False
         Me.DataGridView_Patients.AllowUserToResizeRows = False
         Me.DataGridView_Patients.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DataGridView_Patients.ContextMenuStrip = Me.ContextMenuStrip_PatientView
