@@ -347,6 +347,9 @@ Partial Public Class PatientDataManagement
         End If
         UpdatePatientCount()
     End Sub
+    Private Sub DataGridView_SearchList_SelectionChanged(sender As System.Object, e As System.EventArgs) Handles DataGridView_SearchList.SelectionChanged
+        UpdatePatientCount()
+    End Sub
 
     ''' <summary>
     ''' For the Sex column, the translated label is set as the cell's format string rather than as
@@ -484,6 +487,32 @@ Partial Public Class PatientDataManagement
 
         End If
 
+    End Sub
+    ''' <summary>
+    ''' The search list joins patients and examinations: Sex is labelled as in the patient grid and
+    ''' DateOfExam shows its date part as in the examination grid.
+    ''' </summary>
+    Private Sub DataGridView_SearchList_CellFormatting(sender As System.Object, e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles DataGridView_SearchList.CellFormatting
+        If e.ColumnIndex = DataGridView_SearchList.Columns("Sex").Index Then
+            If e.Value IsNot Nothing Then
+                Select Case e.Value.ToString
+                    Case "1"
+                        e.CellStyle.Format = Language.T(4008, "male")
+                    Case "2"
+                        e.CellStyle.Format = Language.T(4009, "female")
+                    Case "3"
+                        e.CellStyle.Format = Language.T(4011, "other")
+                    Case Else
+                        e.CellStyle.Format = Language.T(4010, "unknown")
+                End Select
+            End If
+        End If
+        If e.ColumnIndex = DataGridView_SearchList.Columns("DateOfExam").Index AndAlso e.Value IsNot DBNull.Value Then
+            Dim sdt As Date
+            sdt = e.Value
+            e.Value = Format(sdt, DateTimeFormatInfo.CurrentInfo.ShortDatePattern)
+            e.FormattingApplied = True
+        End If
     End Sub
     Private Sub DataGridView_ExaminationList_ColumnHeaderMouseClick(sender As System.Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DataGridView_ExaminationList.ColumnHeaderMouseClick
         If e.Button = MouseButtons.Left Then

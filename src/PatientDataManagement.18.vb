@@ -40,6 +40,18 @@ Partial Public Class PatientDataManagement
     End Sub
 
     ''' <summary>
+    ''' Selects the listed patients of a CSV file the user picks (markPatientsFromList).
+    ''' </summary>
+    Private Sub btn_SearchCSV_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_SearchCSV.Click
+        Dim ofd As New OpenFileDialog
+        ofd.Filter = "CSV-" + Language.T(2315, "files") + " (*.csv)|*.csv"
+        ofd.FileName = ""
+        If ofd.ShowDialog() = DialogResult.OK Then
+            markPatientsFromList(ofd.FileName)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Search mode for a new patient. Unlike EnableSearchMode, it also disables export and
     ''' examination deletion and shows neither the cancel and CSV buttons nor the birth date range.
     ''' Does nothing if already in search mode.
@@ -249,6 +261,12 @@ Partial Public Class PatientDataManagement
     End Sub
 
     Private Sub ed_ID_KeyUp(sender As Object, e As KeyEventArgs) Handles ed_ID.KeyUp
+        If e.KeyCode = Keys.Enter Then
+            SendKeys.Send("{TAB}")
+        End If
+    End Sub
+
+    Private Sub TextBox_DOB_KeyUp(sender As Object, e As KeyEventArgs) Handles TextBox_DOB.KeyUp
         If e.KeyCode = Keys.Enter Then
             SendKeys.Send("{TAB}")
         End If

@@ -703,4 +703,23 @@ Partial Public Class PatientDataManagement
 
     End Sub
 
+    ''' <summary>
+    ''' Like the Created handler: on the master PC the table follows the files first, so the
+    ''' removed patient leaves the list; on the slave PCs the list is only reloaded.
+    ''' </summary>
+    Private Sub FileSystemWatcher_DatabaseChanged_Deleted(ByVal sender As Object, ByVal e As System.IO.FileSystemEventArgs) Handles FileSystemWatcher_DatabaseChanged.Deleted
+        If TempPat.FileOK(e.Name) Then
+            If GLB_Settings.boolMasterMode Then
+                Try
+                    TempPat.SyncDatabaseMaster()
+                Catch ex As Exception
+                    ExceptionMessage(ex, "FileSystemWatcher_DatabaseChanged_Deleted failed.", False)
+                End Try
+            End If
+            GLB_boolDatabaseNeedsRedrawing = True
+        ElseIf e.Name = "CATALOG.MDB" And Not GLB_Settings.boolMasterMode Then
+            GLB_boolDatabaseNeedsRedrawing = True
+        End If
+    End Sub
+
 End Class

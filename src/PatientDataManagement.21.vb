@@ -3,6 +3,27 @@ Partial Public Class PatientDataManagement
 
 #Region "Constructor / Deconstructor"
 
+    Private Sub RadioButton_ExamFilterAll_Click(sender As Object, e As EventArgs) Handles RadioButton_ExamFilterAll.Click
+        If RadioButton_ExamFilterAll.Checked = True Then
+            Main.GLB_Settings.iPatientFilterIndex = 0
+            Me.RefreshPatientList(Main.GLB_Settings.iPatientFilterIndex, -1)
+        End If
+    End Sub
+
+    Private Sub RadioButton_ExamFilterDay_Click(sender As Object, e As EventArgs) Handles RadioButton_ExamFilterDay.Click
+        If RadioButton_ExamFilterDay.Checked = True Then
+            Main.GLB_Settings.iPatientFilterIndex = 1
+            Me.RefreshPatientList(Main.GLB_Settings.iPatientFilterIndex, -1)
+        End If
+    End Sub
+
+    Private Sub RadioButton_ExamFilterWeek_Click(sender As Object, e As EventArgs) Handles RadioButton_ExamFilterWeek.Click
+        If RadioButton_ExamFilterWeek.Checked = True Then
+            Main.GLB_Settings.iPatientFilterIndex = 2
+            Me.RefreshPatientList(Main.GLB_Settings.iPatientFilterIndex, -1)
+        End If
+    End Sub
+
     Private Sub RadioButton_ExamFilterMonth_Click(sender As Object, e As EventArgs) Handles RadioButton_ExamFilterMonth.Click
         If RadioButton_ExamFilterMonth.Checked = True Then
             ' Index 3 is written to the shared settings before the refresh, so the list and the

@@ -685,6 +685,29 @@ Partial Public Class PatientDataManagement
 
     End Sub
 
+    ''' <summary>
+    ''' The list holds the enabled databases only (RefreshTexte), so the entry's position is
+    ''' counted over the enabled ones. Filling the list selects the used database and changes
+    ''' nothing.
+    ''' </summary>
+    Private Sub ComboBox_DataBase_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_DataBase.SelectedIndexChanged
+        Dim iDatabaseIndex As Integer
+        Dim iPosition As Integer = -1
+
+        iDatabaseIndex = Main.GLB_Settings.iUsedDatabaseIndex
+        For index As Integer = 0 To Settings.MAX_DB_COUNT
+            If Main.GLB_Settings.OcuDB(index).boolEnabled = True Then
+                iPosition += 1
+                If iPosition = ComboBox_DataBase.SelectedIndex Then Main.GLB_Settings.iUsedDatabaseIndex = index
+            End If
+        Next
+
+        If Not iDatabaseIndex = Main.GLB_Settings.iUsedDatabaseIndex Then
+            ResetDataBinding("")
+            EnableFileSystemWatcherDB()
+        End If
+    End Sub
+
     Private Sub btn_Ende_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Ende.Click
         Me.Close()
     End Sub
