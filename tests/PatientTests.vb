@@ -1,0 +1,66 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>Patients and examinations (J4 to J9, J25): each starts from three typed-in patients.</summary>
+Public Class PatientTests
+
+    ''' <summary>
+    ''' go.xml with these sections. The program looks for go.xml and reads GO.XML, and Mono's
+    ''' file names are case-sensitive, so both are written.
+    ''' </summary>
+    Friend Shared Sub WriteSettings(run As ProgramRun, sSections As String)
+        For Each sName In {"go.xml", "GO.XML"}
+            File.WriteAllText(run.FilePath(sName), "<configuration>" & sSections & "</configuration>")
+        Next
+    End Sub
+
+    Private Shared Function Made() As ProgramRun
+        Dim run As New ProgramRun
+        ' The Clear button shows only when starting without a patient is allowed.
+        WriteSettings(run, "<Misc><AllowStartupWithoutPatient>True</AllowStartupWithoutPatient></Misc>")
+        run.Start("MakePatients")
+        Return run
+    End Function
+
+    Private Shared Function Count(sLog As String, sEntry As String) As Integer
+        Return sLog.Split({vbLf}, StringSplitOptions.None).Count(Function(l) l.Contains("| " & sEntry & " | SUCCESS"))
+    End Function
+
+    <Fact>
+    Public Sub NewPatientsAreSavedAndAudited()
+        Using run = Made()
+            Assert.Equal(3, Count(run.AuditLog(), "patient created"))
+            Assert.Contains("patient read examination list", run.AuditLog())
+            run.Start("RefusedPatients")
+            Assert.Contains("Fields should not be empty.", run.Messages())
+            Assert.Contains("Date:", run.Messages())
+            Assert.Equal(3, Count(run.AuditLog(), "patient created"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RenameKeepsTheExaminationsAndDeleteRemovesThePatient()
+        Using run = Made()
+            run.Start("RenameAndClear")
+            Assert.Contains("| patient renamed | SUCCESS | from: Berg, Anna", run.AuditLog())
+            run.Start("DeletePatient")
+            Assert.Contains("| patient deleted | SUCCESS | patient: Klein, Otto", run.AuditLog())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchFindsThePatientsByTheirExaminations()
+        Using run = Made()
+            run.Start("LiveSearch")
+            run.Start("ExtendedSearch")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExamDateFilterOfTheList()
+        Using run = Made()
+            run.Start("ExamFilter")
+        End Using
+    End Sub
+
+End Class
