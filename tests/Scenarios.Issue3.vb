@@ -18,10 +18,6 @@ Partial Public Class Scenarios
     End Sub
 
     ''' <summary>Raises a control's event as Windows Forms does (OnClick, OnKeyUp...).</summary>
-    Private Shared Sub Raise(c As Control, sOn As String, e As EventArgs)
-        GetType(Control).GetMethod(sOn, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
-    End Sub
-
     Private Shared Sub Key(c As Control, k As Keys)
         Raise(c, "OnKeyUp", New KeyEventArgs(k))
     End Sub

@@ -27,10 +27,6 @@ Partial Public Class Scenarios
     End Sub
 
     ''' <summary>Raises a control's event as the user's input does (OnKeyUp, OnDoubleClick...).</summary>
-    Private Shared Sub Raise(c As Control, sOn As String, e As EventArgs)
-        GetType(Control).GetMethod(sOn, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
-    End Sub
-
     ''' <summary>Device button, then with the examination selected, then a double-click on the patient.</summary>
     Public Shared Sub StartDeviceThreeWays(main As Form)
         Dim m = CType(main, Program)

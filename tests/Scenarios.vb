@@ -5,6 +5,11 @@ Imports Program = PatientDataManagement.PatientDataManagement
 ''' <summary>What a user does in the main window; each runs inside the program (Launcher).</summary>
 Partial Public Class Scenarios
 
+    ''' <summary>Raises a control's event as Windows would (On... method).</summary>
+    Friend Shared Sub Raise(c As Control, sOn As String, e As EventArgs)
+        GetType(Control).GetMethod(sOn, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
     Public Shared Sub Nothing_(main As Form)
     End Sub
 
