@@ -221,19 +221,20 @@ Partial Public Class Settings
         boolFound = False
         sRanking = ""
 
-        ' Windows file names are case-insensitive, so go.xml and GO.XML name the same file.
+        ' The names are spelled as WriteIniFile writes them, in lower case: file names are
+        ' case-sensitive outside Windows.
         If File.Exists("go.xml") Then
             boolContinue = True
-            info = My.Computer.FileSystem.GetFileInfo("GO.XML")
+            info = My.Computer.FileSystem.GetFileInfo("go.xml")
             ' A file under 7 bytes is treated as corrupt and replaced by go.xml.bak, but only if
             ' the backup is larger than 7 bytes. Otherwise nothing is read and the defaults above
             ' stand.
             If info.Length < 7 Then
                 MsgBox("Config-File is corrupt. Repairing.")
                 If File.Exists("go.xml.bak") Then
-                    info = My.Computer.FileSystem.GetFileInfo("GO.XML.bak")
+                    info = My.Computer.FileSystem.GetFileInfo("go.xml.bak")
                     If info.Length > 7 Then
-                        File.Copy("go.xml.bak", "GO.XML", True)
+                        File.Copy("go.xml.bak", "go.xml", True)
                     Else
                         ' This also leaves boolFound False, so the start order is later built from
                         ' the enabled devices.
