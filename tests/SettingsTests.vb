@@ -40,6 +40,10 @@ Public Class SettingsTests
             File.WriteAllBytes(run.FilePath("go.xml"), New Byte(99) {})
             Check(run, "CommentIsBefore")
             Assert.Equal(sBefore, File.ReadAllText(run.FilePath("go.xml")))
+            File.WriteAllText(run.FilePath("go.xml"), "<x/>")
+            Check(run, "CommentIsBefore")
+            Assert.Contains("Config-File is corrupt. Repairing.", run.Messages())
+            Assert.Equal(sBefore, File.ReadAllText(run.FilePath("go.xml")))
         End Using
     End Sub
 
