@@ -76,7 +76,7 @@ Partial Public Class Scenarios
                 s.RadioButton_EmailSMTP.Checked = True
                 s.TextBox_EmailSMTPServer.Text = "127.0.0.1"
                 s.TextBox_EMailSMTPUser.Text = "doc"
-                s.MaskedTextBox_EMailSMTPPwd.Text = "Geheim-42!"
+                s.MaskedTextBox_EMailSMTPPwd.Text = "Geheim-42!-zwei-Bloecke-lang"
                 s.TextBox_EmailFrom.Text = "doc@example.org"
                 s.CheckBox_DICOM_MWL.Checked = True
                 s.TextBox_DICOM_MWL_Parameter.Text = "-W 127.0.0.1 3320 -aec MWL -aet DEV"
@@ -117,7 +117,7 @@ Partial Public Class Scenarios
                 Assert.True(s.RadioButton_EmailSMTP.Checked)
                 Assert.Equal("127.0.0.1", s.TextBox_EmailSMTPServer.Text)
                 Assert.Equal("doc", s.TextBox_EMailSMTPUser.Text)
-                Assert.Equal("Geheim-42!", s.MaskedTextBox_EMailSMTPPwd.Text)
+                Assert.Equal("Geheim-42!-zwei-Bloecke-lang", s.MaskedTextBox_EMailSMTPPwd.Text)
                 Assert.Equal("doc@example.org", s.TextBox_EmailFrom.Text)
                 s.TabControl_Settings.SelectedTab = s.TabPage_DICOM
                 Assert.True(s.GroupBox_DICOM_MWL.Visible)

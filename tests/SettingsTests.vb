@@ -12,7 +12,7 @@ Public Class SettingsTests
             run.Start("SettingsSaveAllTabs")
             Dim sGoXml As String = File.ReadAllText(run.FilePath("go.xml"))
             Assert.Contains("<SMTPPwd>", sGoXml)
-            Assert.DoesNotContain("Geheim-42!", sGoXml)
+            Assert.DoesNotContain("Geheim-42!-zwei-Bloecke-lang", sGoXml)
             Assert.True(File.Exists(run.FilePath("clinic/catalog.mdb")))
             Check(run, "SettingsReadBackThenCancel")
             Assert.Equal(sGoXml, File.ReadAllText(run.FilePath("go.xml")))
