@@ -8,7 +8,7 @@ Imports System.Windows.Forms
 ''' window is up and idle the named scenario (Scenarios) runs in it and closes it.
 ''' The scenario's name comes in the environment variable PDM_SCENARIO, so that the command line
 ''' holds only the program's own arguments (the program reads Environment.CommandLine).
-''' Exit code 0 when all went well.
+''' Exit code 0 when all went well; a scenario other than Nothing_ fails when the window never came up.
 ''' Message boxes are answered with their first button and their text is kept in messages.txt;
 ''' other dialogs go to OnDialog, which a scenario sets.
 ''' </summary>
@@ -36,6 +36,7 @@ Public Module Launcher
         Catch ex As Exception
             m_sError &= ex.ToString
         End Try
+        If Not m_boolDone AndAlso m_sScenario <> "Nothing_" Then m_sError &= "the main window never came up"
         Console.Error.Write(m_sError)
         Return If(m_sError = "", 0, 1)
     End Function

@@ -37,12 +37,12 @@ Public Class ProgramRun
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("PDM_SCENARIO") = sScenario
         Using p As Process = Process.Start(info)
-            Dim sError As String = p.StandardError.ReadToEnd()
+            Dim sError = p.StandardError.ReadToEndAsync()
             If Not p.WaitForExit(120000) Then
                 p.Kill()
                 Throw New TimeoutException("the program did not end")
             End If
-            If p.ExitCode <> 0 Then Throw New Exception(sError)
+            If p.ExitCode <> 0 Then Throw New Exception(sError.Result)
         End Using
     End Sub
 
