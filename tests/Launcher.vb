@@ -57,6 +57,8 @@ Public Module Launcher
     End Sub
 
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
+        ' A default-instance dialog (MoveExam) is the same form each time it is shown.
+        m_seen.RemoveWhere(Function(f) Not f.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Not f.Modal OrElse m_seen.Contains(f) Then Continue For
             m_seen.Add(f)
