@@ -95,7 +95,7 @@ Partial Public Class Scenarios
 
     ''' <summary>
     ''' A device run left temp_pat.dat behind (Berg's file): starting the device for Muster offers
-    ''' it through Dialog_SelectDatabase, and the second database is chosen; no device starts.
+    ''' it through Dialog_SelectDatabase: the second database is chosen, then Cancel; no device starts.
     ''' </summary>
     Public Shared Sub OrphanedData(main As Form)
         Dim m = CType(main, Program)
@@ -114,6 +114,14 @@ Partial Public Class Scenarios
         Assert.Equal("Orphaned data found:Standard,Second", sOffered)
         Assert.False(File.Exists(sTemp))
         Assert.False(File.Exists(Path.Combine(Directory.GetCurrentDirectory(), "dev", "GO_CALL.NFO")))
+        ' Cancel keeps the data under a new name in the device folder.
+        File.Copy(SelectPatient(m, "Berg").Replace("\", "/"), sTemp)
+        SelectPatient(m, "Muster")
+        Launcher.OnDialog = Sub(f) CType(f, Global.PatientDataManagement.Dialog_SelectDatabase).Cancel_Button.PerformClick()
+        m.btn_Device1.PerformClick()
+        Pump(1000)
+        Assert.False(File.Exists(sTemp))
+        Assert.Single(Directory.GetFiles(Path.GetDirectoryName(sTemp), "temp_pat_*.dat"))
     End Sub
 
     ''' <summary>L, U, S typed in the patient list shows Label_Pi and unlocks the service keys.</summary>
@@ -137,7 +145,7 @@ Partial Public Class Scenarios
 
     ''' <summary>
     ''' F2 file info; F6 moves Muster's examination of 2020 to Berg; F12 copies Berg's to Klein;
-    ''' Ctrl+F9 numbers the IDs, Ctrl+F7 clears them; F7, F8, Shift+F9 rewrite the files.
+    ''' Ctrl+F9 numbers the IDs, Ctrl+F7 clears them; Alt+F7, F7, F8, Shift+F9 rewrite the files.
     ''' </summary>
     Public Shared Sub ServiceKeys(main As Form)
         Dim m = CType(main, Program)
@@ -171,11 +179,19 @@ Partial Public Class Scenarios
         Key(m.DataGridView_Patients, Keys.F7 Or Keys.Control)
         Key(m.DataGridView_Patients, Keys.F5)
         Assert.Equal(",,", String.Join(",", m.DataGridView_Patients.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("ExternalID").Value.ToString)))
-        For Each k In {Keys.F7, Keys.F8, Keys.F9 Or Keys.Shift}
+        ' Alt+F7 asks for the code page (InputBox).
+        Dim sAsked As String = ""
+        Launcher.OnDialog = Sub(f)
+                                sAsked = f.Text
+                                f.Controls.OfType(Of TextBox).First().Text = "1252"
+                                f.AcceptButton.PerformClick()
+                            End Sub
+        For Each k In {Keys.F7 Or Keys.Alt, Keys.F7, Keys.F8, Keys.F9 Or Keys.Shift}
             Key(m.DataGridView_Patients, k)
             Pump(300)
             Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
         Next
+        Assert.NotEqual("", sAsked)
         SelectPatient(m, "Klein")
         Assert.Equal(2, g.Rows.Count)
     End Sub
