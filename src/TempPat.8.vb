@@ -666,14 +666,14 @@ Partial Public Class TempPat
         destinationEncoding = Encoding.GetEncoding(1252)
         sourceEncoding = Encoding.GetEncoding(437)
 
-        ' 65001 decodes names and ID as UTF-8 and skips ztrim; every other value goes through the
+        ' 65001 decodes names and ID as UTF-8; every other value goes through the
         ' range check below.
         If iCodePage = 65001 Then
             sourceEncoding = Text.Encoding.UTF8
 
             sLastName = sourceEncoding.GetString(bLastName)
             sFirstName = sourceEncoding.GetString(bFirstName)
-            sID = sourceEncoding.GetString(b4)
+            sID = ztrim(sourceEncoding.GetString(b4))
 
         Else
 

@@ -198,23 +198,27 @@ Partial Public Class Scenarios
 
     ''' <summary>
     ''' A second Muster, born the same day, with another ID: F9 merges the two after the choice in
-    ''' Dialog_MultipleChanges; F10 and Shift+F10 rebuild the list and the files (FirstStart).
+    ''' Dialog_MultipleChanges, and a second Klein, with an ID, unasked (a file's empty ID read as
+    ''' empty); F10 and Shift+F10 rebuild the list and the files (FirstStart).
     ''' </summary>
     Public Shared Sub MergeAndRebuild(main As Form)
         Dim m = CType(main, Program)
         TypePatient(m, "Muster", "Max", "03.03.1961", "ID43")
-        Assert.Equal("Berg,Klein,Muster,Muster", Names(m.DataGridView_Patients))
+        TypePatient(m, "Klein", "Otto", "01.01.1950", "K1")
+        Assert.Equal("Berg,Klein,Klein,Muster,Muster", Names(m.DataGridView_Patients))
         Unlock(m)
         Dim sOffered As String = ""
         Launcher.OnDialog = Sub(f)
                                 Dim d = CType(f, Global.PatientDataManagement.Dialog_MultipleChanges)
-                                sOffered = d.RadioButton1.Text & "|" & d.RadioButton2.Text
+                                sOffered &= d.RadioButton1.Text & "|" & d.RadioButton2.Text & ";"
                                 d.OK_Button.PerformClick()
                             End Sub
         Key(m.DataGridView_Patients, Keys.F9)
         Pump(500)
         Assert.Contains("ID42", sOffered)
         Assert.Contains("ID43", sOffered)
+        ' Klein without an ID goes into Klein with one unasked.
+        Assert.DoesNotContain("Klein", sOffered)
         Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
         Launcher.OnDialog = Nothing
         Key(m.DataGridView_Patients, Keys.F10)
