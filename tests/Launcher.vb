@@ -57,11 +57,12 @@ Public Module Launcher
     End Sub
 
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
-        ' A default-instance dialog (MoveExam) is the same form each time it is shown.
-        m_seen.RemoveWhere(Function(f) Not f.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Not f.Modal OrElse m_seen.Contains(f) Then Continue For
             m_seen.Add(f)
+            ' A dialog shown again (MoveExam's default instance, one merge dialog for all pairs)
+            ' is answered again.
+            AddHandler f.VisibleChanged, Sub() If Not f.Visible Then m_seen.Remove(f)
             Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If text IsNot Nothing Then
                 File.AppendAllText("messages.txt", CStr(text.GetValue(f)) & Environment.NewLine)
