@@ -169,6 +169,10 @@ Partial Public Class PatientDataManagement
         StartDevice(iButton2Device(9), True, -1, 0, False, False, Nothing)
     End Sub
 
+    Private Sub Button_CancelCallAll_Click(sender As Object, e As EventArgs) Handles Button_CancelCallAll.Click
+        GLB_boolCancelCallAll = True
+    End Sub
+
     Private Sub Button_Backup_Click(sender As Object, e As EventArgs) Handles Button_Backup.Click
         Dim row_index As Integer
         Dim sFiles() As String
@@ -186,6 +190,32 @@ Partial Public Class PatientDataManagement
         DataGridView_Patients.CurrentCell = Nothing
         Windows.Forms.Application.DoEvents()
         ResetDataBinding("")
+    End Sub
+
+    Private Sub Button_CheckMWL_Click(sender As Object, e As EventArgs) Handles Button_CheckMWL.Click
+        Dim GDT As New GDTsatz
+        Dim i As Integer
+        GLB_MWL.sExePath = sExePath
+        If GLB_MWL.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            GDT.sNachname = GLB_MWL.Patient.sLastName
+            GDT.sVorname = GLB_MWL.Patient.sFirstName
+            GDT.dDOB = GLB_MWL.Patient.dDOB
+            GDT.sPatID = GLB_MWL.Patient.sID
+            GDT.bGeschlecht = GLB_MWL.Patient.bSex
+            GDT.iCodePage = GLB_MWL.Patient.iCodePage
+            AddMWLPatient(GDT)
+            ' Written after the patient is selected, which would delete it; StartDevice hands it
+            ' to the device as MWLDCM.nfo.
+            File.WriteAllText(sExePath & "\MWLDCMGO.nfo", GLB_MWL.Patient.sMWLRawInfo)
+            If GLB_Settings.boolMWLstartScheduledAETitle Then
+                For i = 1 To Devices.iDevicesCount
+                    If GLB_Settings.Devices.aDevices(i).bEnabled And GLB_Settings.Devices.aDevices(i).sAETitle = GLB_MWL.Patient.sScheduledStationAETitle Then
+                        StartDevice(i, False, -1, 0, False, True, GDT)
+                        Exit For
+                    End If
+                Next i
+            End If
+        End If
     End Sub
 
 

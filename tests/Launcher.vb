@@ -6,7 +6,9 @@ Imports System.Windows.Forms
 ''' Starts the program as its users do, from a program folder holding its exe and this one
 ''' (ProgramRun copies both there): Main runs with the given arguments, and once the main
 ''' window is up and idle the named scenario (Scenarios) runs in it and closes it.
-''' Arguments: scenario name, then the program's own arguments. Exit code 0 when all went well.
+''' The scenario's name comes in the environment variable PDM_SCENARIO, so that the command line
+''' holds only the program's own arguments (the program reads Environment.CommandLine).
+''' Exit code 0 when all went well; a scenario other than Nothing_ fails when the window never came up.
 ''' Message boxes are answered with their first button and their text is kept in messages.txt;
 ''' other dialogs go to OnDialog, which a scenario sets.
 ''' </summary>
@@ -19,17 +21,22 @@ Public Module Launcher
     Private ReadOnly m_seen As New HashSet(Of Form)
 
     Public Function Main(args() As String) As Integer
-        m_sScenario = args(0)
+        m_sScenario = Environment.GetEnvironmentVariable("PDM_SCENARIO")
         Dim program As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PatientDataManagement.exe"))
         AddHandler Application.Idle, AddressOf OnIdle
         Dim answer As New Timer With {.Interval = 200}
         AddHandler answer.Tick, AddressOf AnswerDialogs
         answer.Start()
+        ' A Sub named <scenario>_Before runs before the program starts, to answer the dialogs its
+        ' start shows before the main window (OnDialog).
+        Dim before As MethodInfo = GetType(Scenarios).GetMethod(m_sScenario & "_Before")
+        If before IsNot Nothing Then before.Invoke(Nothing, Nothing)
         Try
             program.EntryPoint.Invoke(Nothing, Nothing)
         Catch ex As Exception
             m_sError &= ex.ToString
         End Try
+        If Not m_boolDone AndAlso m_sScenario <> "Nothing_" Then m_sError &= "the main window never came up"
         Console.Error.Write(m_sError)
         Return If(m_sError = "", 0, 1)
     End Function
@@ -54,8 +61,9 @@ Public Module Launcher
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Visible OrElse Not f.Modal OrElse m_seen.Contains(f) Then Continue For
             m_seen.Add(f)
-            ' A dialog shown again (a default instance) is answered again.
-            AddHandler f.FormClosed, Sub() m_seen.Remove(f)
+            ' A dialog shown again (MoveExam's default instance, one merge dialog for all pairs)
+            ' is answered again.
+            AddHandler f.VisibleChanged, Sub() If Not f.Visible Then m_seen.Remove(f)
             Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If text IsNot Nothing Then
                 File.AppendAllText("messages.txt", CStr(text.GetValue(f)) & Environment.NewLine)
