@@ -408,7 +408,7 @@ Public Class Backup
         If Microsoft.VisualBasic.Right(sPath.ToUpper, 8) = "TOPO.DAT" Then
             sImportPath = sPath
         Else
-            sImportPath = sPath & "\topo.dat"
+            sImportPath = sPath & "\TOPO.DAT"
         End If
         ' The last three characters are swapped for the bitmap folder, e.g. "D:\Save\topo.dat"
         ' becomes "D:\Save\topo.BMP".

@@ -58,7 +58,7 @@ Partial Public Class Import
 
         If RadioButton_Folder.Checked = True Then
             sPath = TextBox_Path.Text
-            ' The trailing backslash is stripped so that appending "\topo.dat" does not produce a
+            ' The trailing backslash is stripped so that appending "\TOPO.DAT" does not produce a
             ' double separator.
             If Strings.Right(sPath, 1) = "\" Then
                 sPath = Strings.Left(sPath, Len(sPath) - 1)
@@ -66,27 +66,27 @@ Partial Public Class Import
             ' ToUpper makes the check case-insensitive, so "Topo.DAT" is not appended a second
             ' time.
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
-                sPath &= "\topo.dat"
+                sPath &= "\TOPO.DAT"
             End If
-            ' The last three characters are swapped, so "C:\x\topo.dat" becomes "C:\x\topo.bmp".
-            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "bmp"
+            ' The last three characters are swapped, so "C:\x\TOPO.DAT" becomes "C:\x\TOPO.BMP".
+            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "BMP"
             boolOnlyInsert = True
         End If
         If RadioButton_U12.Checked = True Then
             sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
-                sPath &= "\topo.dat"
+                sPath &= "\TOPO.DAT"
             End If
-            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "bmp"
+            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "BMP"
             boolOnlyInsert = True
         End If
         ' A unit without a USB device ID uses the temp path, just like U12.
         If RadioButton_Unit.Checked = True AndAlso cUSBDeviceID <= 0 Then
             sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
-                sPath &= "\topo.dat"
+                sPath &= "\TOPO.DAT"
             End If
-            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "bmp"
+            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "BMP"
             boolOnlyInsert = True
         End If
 
@@ -99,9 +99,9 @@ Partial Public Class Import
         If RadioButton_Unit.Checked = True AndAlso cUSBDeviceID > 0 Then
             sPath = PatientDataManagement.sTempPath
             If Strings.Right(sPath.ToUpper, 8) <> "TOPO.DAT" Then
-                sPath &= "\topo.dat"
+                sPath &= "\TOPO.DAT"
             End If
-            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "bmp"
+            sExportPath = Strings.Left(sPath, Len(sPath) - 3) & "BMP"
             BuildPatFilesFromUSB(sPath, sExportPath)
             boolOnlyInsert = True
             CheckBox_IgnoreID.Checked = True

@@ -157,7 +157,7 @@ Partial Public Class Import
         Else
             ' Any path not already ending in topo.dat gets \topo.dat appended, including an empty
             ' path when no source is checked. The patient file name is then joined beneath it.
-            sPatientPath = sTempPath & "\topo.dat"
+            sPatientPath = sTempPath & "\TOPO.DAT"
         End If
         sTempPath = sPatientPath
 

@@ -322,6 +322,32 @@ Partial Public Class PatientDataManagement
         UpdateExaminationView(False)
     End Sub
 
+    ''' <summary>
+    ''' Patient files waiting in the TOPO.DAT folder of the automatic-import path are imported
+    ''' without input (Import mode 2). The timer stays off while the import runs.
+    ''' </summary>
+    Private Sub Timer_CorvisAutoImport_Tick(sender As Object, e As EventArgs) Handles Timer_CorvisAutoImport.Tick
+        Dim sSourceFolder As String = Main.GLB_Settings.sCorvisAutoImportPath & "\TOPO.DAT"
+        Timer_CorvisAutoImport.Enabled = False
+        If Main.GLB_Settings.boolCorvisAutoImportEnable AndAlso Directory.Exists(sSourceFolder) AndAlso Directory.GetFiles(sSourceFolder).Length > 0 Then
+            Dim objImportDialog As New Import()
+            objImportDialog.bytModus = 2
+            objImportDialog.sAutoImportFolder = Main.GLB_Settings.sCorvisAutoImportPath
+            objImportDialog.boolRemoveSourceFiles = Main.GLB_Settings.boolCorvisAutoImportRemoveSource
+            objImportDialog.boolIgnoreID = Main.GLB_Settings.boolImportIgnoreID
+            objImportDialog.setDatabaseIndex(Main.GLB_Settings.iUsedDatabaseIndex)
+            objImportDialog.GLB_sPatientFolder = Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainDataPath
+            FileSystemWatcher_DatabaseChanged.EnableRaisingEvents = False
+            If objImportDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                ResetDataBinding(objImportDialog.sLastImportedFile)
+                Application.DoEvents()
+                UpdateExaminationView(False)
+            End If
+            EnableFileSystemWatcherDB()
+        End If
+        Timer_CorvisAutoImport.Enabled = True
+    End Sub
+
     Private Sub SQLSearch()
         Dim oStartTime, oEndTime As Date
         Dim ts As TimeSpan

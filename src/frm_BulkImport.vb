@@ -365,7 +365,7 @@ Public Class frm_BulkImport
         If Strings.Right(sPath.ToUpper, 8) = "TOPO.DAT" Then
             pentacamSubFileName = sPath
         Else
-            pentacamSubFileName = sPath & "\topo.dat"
+            pentacamSubFileName = sPath & "\TOPO.DAT"
         End If
         dir = New DirectoryInfo(pentacamSubFileName)
         If Not dir.Exists Then
@@ -384,8 +384,8 @@ Public Class frm_BulkImport
         End If
         ' The caller relies on this ByRef update to build the paths of the exam files.
         sPath = pentacamSubFileName
-        ' Swaps the last three characters, so "...\topo.dat" becomes "...\topo.bmp".
-        pentacamBmp = Strings.Left(pentacamSubFileName, Len(pentacamSubFileName) - 3) & "bmp"
+        ' Swaps the last three characters, so "...\TOPO.DAT" becomes "...\TOPO.BMP".
+        pentacamBmp = Strings.Left(pentacamSubFileName, Len(pentacamSubFileName) - 3) & "BMP"
 
         For Each file In dir.GetFiles()
             ' Only file names of 11 or 12 characters are read as patient files; all other files

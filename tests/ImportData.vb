@@ -1,0 +1,65 @@
+Imports System.IO
+
+''' <summary>Input data for the import, backup and control-unit tests, made as the devices make it.</summary>
+Friend Module ImportData
+
+    ''' <summary>
+    ''' A patient file: the program's own 1024-byte header (TempPat.GeneratePatientFile), then one
+    ''' 256-byte one-page record per examination of device 19 (no bitmaps): page count at 6, device
+    ''' at 9, eye at 10, day, month and year at 11..13, time at 28..30.
+    ''' </summary>
+    Sub WritePatient(sFolder As String, sFile As String, sLast As String, sFirst As String, dDOB As Date, iExams As Integer, Optional sID As String = "")
+        Directory.CreateDirectory(sFolder)
+        Dim sPath As String = Path.Combine(sFolder, sFile)
+        Global.PatientDataManagement.TempPat.GeneratePatientFile(sPath, 1, sLast, sFirst, sID, "", "", "", "", "", dDOB, 0, 1252)
+        Using fs As New FileStream(sPath, FileMode.Append)
+            For i = 1 To iExams
+                Dim rec(255) As Byte
+                rec(6) = 1 : rec(9) = 19 : rec(10) = CByte(i Mod 2 + 1)
+                rec(11) = CByte(i) : rec(12) = 5 : rec(13) = 24 : rec(14) = 20
+                rec(28) = 10 : rec(29) = CByte(i) : rec(30) = 0
+                fs.Write(rec, 0, 256)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Two patients (2 and 1 examinations) in sFolder\TOPO.DAT (the case the program writes).</summary>
+    Sub WriteTwoPatients(sFolder As String, Optional sPrefix As String = "")
+        WritePatient(Path.Combine(sFolder, "TOPO.DAT"), "AAAAAAAA.A61", sPrefix & "Adler", "Anna", #3/2/1961#, 2)
+        WritePatient(Path.Combine(sFolder, "TOPO.DAT"), "BBBBBBBB.B72", sPrefix & "Berg", "Bernd", #7/1/1972#, 1)
+    End Sub
+
+    ''' <summary>A go.xml with the given settings: "Section/Name", value, ...; the rest keeps its default
+    ''' (written as GO.XML too: ReadIniFile tests for go.xml but opens GO.XML).</summary>
+    Sub WriteSettings(run As ProgramRun, ParamArray pairs() As String)
+        Dim doc As New XElement("configuration")
+        For i = 0 To pairs.Length - 1 Step 2
+            Dim parts = pairs(i).Split("/"c)
+            Dim section = doc.Element(parts(0))
+            If section Is Nothing Then
+                section = New XElement(parts(0))
+                doc.Add(section)
+            End If
+            section.Add(New XElement(parts(1), pairs(i + 1)))
+        Next
+        doc.Save(run.FilePath("go.xml"))
+        doc.Save(run.FilePath("GO.XML"))
+    End Sub
+
+    ''' <summary>The main data folder and bitmap folder the tests name in go.xml.</summary>
+    Function DataSettings(run As ProgramRun) As String()
+        Return {"Data/MainDataFolder", run.FilePath("DATA"), "Data/MainBitmapFolder", run.FilePath("BMP")}
+    End Function
+
+    ''' <summary>One value from catalog.mdb (an SQLite file here), through Debian's sqlite3.</summary>
+    Function Sql(run As ProgramRun, sQuery As String) As String
+        Dim info As New ProcessStartInfo("sqlite3", run.FilePath("catalog.mdb") & " """ & sQuery & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(info)
+            Dim s As String = p.StandardOutput.ReadToEnd().Trim()
+            p.WaitForExit()
+            Return s
+        End Using
+    End Function
+
+End Module
