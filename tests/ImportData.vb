@@ -62,4 +62,25 @@ Friend Module ImportData
         End Using
     End Function
 
+    ''' <summary>
+    ''' A U12 file as the export writes it: the file count, name and length of each file of
+    ''' sFolder\TOPO.DAT, an empty line, the marker line, an empty line, then the files' bytes.
+    ''' </summary>
+    Sub WriteU12(sFile As String, sFolder As String)
+        Dim files() As String = Directory.GetFiles(Path.Combine(sFolder, "TOPO.DAT"))
+        Dim head As New Text.StringBuilder(files.Length & vbCrLf)
+        For Each f In files
+            head.Append("TOPO.DAT\" & Path.GetFileName(f) & vbCrLf & New FileInfo(f).Length & vbCrLf)
+        Next
+        head.Append(vbCrLf & "Following data is binary:" & vbCrLf & vbCrLf)
+        Using fs As New FileStream(sFile, FileMode.Create)
+            Dim b() As Byte = Text.Encoding.ASCII.GetBytes(head.ToString())
+            fs.Write(b, 0, b.Length)
+            For Each f In files
+                b = File.ReadAllBytes(f)
+                fs.Write(b, 0, b.Length)
+            Next
+        End Using
+    End Sub
+
 End Module

@@ -1,9 +1,11 @@
 ' Stand-in for the USBIO driver of the USB control unit (the hand-held device).
 ' The program talks to the unit through two unmanaged buffers (pWriteBuffer,
-' pReadBuffer) and Write(n) / Read(n, iRet). This base has no transport: no unit
-' is ever found, PingOK is False, Write sends nothing and Read returns False with
-' 0 bytes. A later transport only needs to fill in OpenDevice, SendBytes and
-' ReceiveBytes.
+' pReadBuffer) and Write(n) / Read(n, iRet). The unit is emulated: it holds the
+' patient and examination records of the text file that the environment variable
+' PDM_USBUNIT names (README.md). Without that file no unit is found, PingOK is
+' False, Write sends nothing and Read returns False with 0 bytes.
+' Records file, one line each:  P;<number>;<last name>;<first name>;<yyyy-MM-dd>
+' followed by that patient's  E;<yyyy-MM-dd HH:mm:ss>;<eye 0/1>;<type bits>
 Imports System.Runtime.InteropServices
 
 Public Class USBIO
@@ -88,24 +90,111 @@ Public Class USBIO
         If Not PingOK() Then CloseUSB()
     End Sub
 
-    ' ---- transport (none yet) ----
+    ' ---- transport: the emulated unit ----
+
+    ' Answers waiting to be read, one block per Read.
+    Private ReadOnly m_answers As New Queue(Of Byte())
+    Private m_iPatient As Integer = -1
+
+    Private Shared Function RecordsFile() As String
+        Return Environment.GetEnvironmentVariable("PDM_USBUNIT")
+    End Function
 
     ' Looks for a unit of type iDeviceID; returns its handle or IntPtr.Zero.
     Protected Overridable Function OpenDevice() As IntPtr
-        Return IntPtr.Zero
+        If String.IsNullOrEmpty(RecordsFile()) OrElse Not IO.File.Exists(RecordsFile()) Then Return IntPtr.Zero
+        Return New IntPtr(1)
     End Function
 
     Protected Overridable Sub CloseDevice(hDevice As IntPtr)
+        m_answers.Clear()
     End Sub
 
-    ' Sends iCount bytes from pWriteBuffer; returns the number sent.
+    ' Sends iCount bytes from pWriteBuffer; returns the number sent. Commands are
+    ' &H10 'P' <command> [number high, low]: 0 count, 1 list, 2 examination count of a
+    ' patient, 3 its examinations, 4 the data blocks of one examination, 8 delete a patient.
     Protected Overridable Function SendBytes(iCount As Integer) As Integer
-        Return 0
+        Dim cmd(iCount - 1) As Byte
+        Marshal.Copy(pWriteBuffer, cmd, 0, iCount)
+        If iCount < 3 OrElse cmd(0) <> &H10 OrElse cmd(1) <> &H50 Then Return iCount
+        Dim iNumber As Integer = If(iCount >= 5, cmd(3) * 256 + cmd(4), 0)
+        Dim lines As List(Of String) = IO.File.ReadAllLines(RecordsFile()).ToList()
+        Dim patients = lines.Select(Function(l, i) New With {.Line = l, .Index = i}).Where(Function(x) x.Line.StartsWith("P;")).ToList()
+        Select Case cmd(2)
+            Case &H0
+                Dim answer(63) As Byte
+                answer(1) = CByte(patients.Count \ 256) : answer(2) = CByte(patients.Count Mod 256)
+                m_answers.Enqueue(answer)
+            Case &H1
+                For Each p In patients
+                    Dim f() As String = p.Line.Split(";"c)
+                    Dim d As Date = Date.Parse(f(4), Globalization.CultureInfo.InvariantCulture)
+                    Dim rec(127) As Byte
+                    rec(3) = CByte(CInt(f(1)) \ 256) : rec(4) = CByte(CInt(f(1)) Mod 256)
+                    Text.Encoding.ASCII.GetBytes(f(2), 0, Math.Min(31, f(2).Length), rec, 5)
+                    rec(50) = CByte(d.Day) : rec(51) = CByte(d.Month) : rec(52) = CByte(d.Year \ 256) : rec(53) = CByte(d.Year Mod 256)
+                    Text.Encoding.ASCII.GetBytes(f(3), 0, Math.Min(31, f(3).Length), rec, 69)
+                    m_answers.Enqueue(rec)
+                Next
+            Case &H2
+                m_iPatient = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = iNumber)
+                Dim answer(63) As Byte
+                Dim iExams As Integer = Exams(lines, patients, m_iPatient).Count
+                answer(0) = CByte(iExams \ 256) : answer(1) = CByte(iExams Mod 256)
+                m_answers.Enqueue(answer)
+            Case &H3
+                For Each e In Exams(lines, patients, m_iPatient)
+                    Dim f() As String = e.Split(";"c)
+                    Dim d As Date = Date.Parse(f(1), Globalization.CultureInfo.InvariantCulture)
+                    Dim rec(63) As Byte
+                    rec(1) = CByte(d.Day) : rec(2) = CByte(d.Month) : rec(3) = CByte(d.Year \ 256) : rec(4) = CByte(d.Year Mod 256)
+                    rec(5) = CByte(d.Hour) : rec(6) = CByte(d.Minute) : rec(7) = CByte(d.Second)
+                    rec(8) = CByte(f(2)) : rec(9) = CByte(f(3))
+                    m_answers.Enqueue(rec)
+                Next
+            Case &H4
+                ' Seven blocks of 256 bytes; bytes 8 and 9 of the first give one image, so no image
+                ' packages follow. The examination's own record leads the first block.
+                For j = 1 To 7
+                    Dim block(255) As Byte
+                    If j = 1 Then
+                        block(9) = 1
+                        Dim e As String = Exams(lines, patients, m_iPatient)(iNumber)
+                        Text.Encoding.ASCII.GetBytes(e, 0, Math.Min(200, e.Length), block, 16)
+                    End If
+                    m_answers.Enqueue(block)
+                Next
+            Case &H8
+                Dim iAt As Integer = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = iNumber)
+                If iAt >= 0 Then
+                    Dim iFirst As Integer = patients(iAt).Index
+                    Dim iEnd As Integer = If(iAt + 1 < patients.Count, patients(iAt + 1).Index, lines.Count)
+                    lines.RemoveRange(iFirst, iEnd - iFirst)
+                    IO.File.WriteAllLines(RecordsFile(), lines)
+                End If
+        End Select
+        Return iCount
+    End Function
+
+    ' The examination lines of the patient at position iPatient of the list.
+    Private Shared Function Exams(lines As List(Of String), patients As IEnumerable(Of Object), iPatient As Integer) As List(Of String)
+        Dim result As New List(Of String)
+        If iPatient < 0 Then Return result
+        Dim p As Object = patients(iPatient)
+        For i = CInt(p.Index) + 1 To lines.Count - 1
+            If lines(i).StartsWith("P;") Then Exit For
+            If lines(i).StartsWith("E;") Then result.Add(lines(i))
+        Next
+        Return result
     End Function
 
     ' Fills pReadBuffer with up to iCount bytes; returns the number received.
     Protected Overridable Function ReceiveBytes(iCount As Integer) As Integer
-        Return 0
+        If m_answers.Count = 0 Then Return 0
+        Dim answer() As Byte = m_answers.Dequeue()
+        Dim n As Integer = Math.Min(iCount, answer.Length)
+        Marshal.Copy(answer, 0, pReadBuffer, n)
+        Return n
     End Function
 
     Private Shared Sub ClearBuffer(p As IntPtr)
