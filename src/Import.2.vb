@@ -449,7 +449,7 @@ Partial Public Class Import
 
         For Each objPatRow In objPatSelRows
             ' lösche Patient
-            intFilenr = Val(Mid$(objPatRow.Cells("Filename").Value.ToString, 4))
+            intFilenr = Convert.ToUInt32(Mid$(objPatRow.Cells("Filename").Value.ToString, 4), 16)
 
             ' The file number goes out high byte first: 258 gives 1 in byte 3 and 2 in byte 4.
             bytData = intFilenr \ 256

@@ -122,7 +122,7 @@ Partial Public Class Scenarios
     End Sub
 
     ''' <summary>
-    ''' The USB control unit (port "USB PARK"): its list is read, the second patient is deleted on
+    ''' The USB control unit (port "USB PARK"): its list is read, Lang (number 26) is deleted on
     ''' the unit with Del, and the first is imported.
     ''' </summary>
     Public Shared Sub ImportUsbUnit(main As Form)
@@ -136,7 +136,7 @@ Partial Public Class Scenarios
                          Exit Sub
                      End If
                      imp.DataGridView_PatientList.ClearSelection()
-                     imp.DataGridView_PatientList.Rows(1).Selected = True
+                     imp.DataGridView_PatientList.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("LastName").Value) = "Lang").Selected = True
                      Raise(imp.DataGridView_PatientList, "OnKeyUp", New KeyEventArgs(Keys.Delete))
                      listed.Add(imp.DataGridView_PatientList.Rows.Count)
                      imp.DataGridView_PatientList.SelectAll()
@@ -145,6 +145,9 @@ Partial Public Class Scenarios
                  End Sub)
         m.btn_Import.PerformClick()
         Application.DoEvents()
+        ' Forms left over are finalized now: Mono's finalizer fails on them once WinForms has shut down.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         File.WriteAllText("listed.txt", String.Join(",", listed))
     End Sub
 
