@@ -127,4 +127,31 @@ Public Class ImportTests
         End Using
     End Sub
 
+    ' Blocked: Mono's SerialPort.Open sets the RTS line (ioctl TIOCMGET), which a pseudo-terminal
+    ' refuses ("Inappropriate ioctl for device"), so the program cannot open the socat end.
+    <Fact(Skip:="Mono's SerialPort cannot open a pseudo-terminal (TIOCMGET)")>
+    Public Sub SerialHandheldUnitTransfersAllPatients()
+        Using run As New ProgramRun
+            File.WriteAllLines(run.FilePath("unit.txt"), {"P;1;Kurz;Karl;1955-04-03", "E;2024-05-06 07:08:09;1", "E;2024-05-07 08:09:10;0",
+                                                          "P;2;Lang;Lisa;1966-11-12", "E;2024-05-08 09:10:11;1"})
+            Settings(run, "Communication/SerialPort", run.FilePath("ttyUSB0"))
+            Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ImportTests).Assembly.CodeBase).LocalPath)
+            Using socat = Process.Start("socat", "pty,raw,echo=0,link=" & run.FilePath("unit") & " pty,raw,echo=0,link=" & run.FilePath("ttyUSB0"))
+                Dim t0 = Date.Now
+                While Not File.Exists(run.FilePath("ttyUSB0")) AndAlso (Date.Now - t0).TotalSeconds < 10
+                    Threading.Thread.Sleep(50)
+                End While
+                Using unit = Process.Start("mono", Path.Combine(sBuild, "HandheldUnit.exe") & " " & run.FilePath("unit") & " " & run.FilePath("unit.txt") & " " & run.FilePath("transfer"))
+                    Try
+                        run.Start("ImportSerialUnit")
+                    Finally
+                        unit.Kill()
+                        socat.Kill()
+                    End Try
+                End Using
+            End Using
+            Assert.Equal("3", Sql(run, "SELECT COUNT(*) FROM tblExamination"))
+        End Using
+    End Sub
+
 End Class

@@ -21,7 +21,14 @@ Partial Public Class Scenarios
                                 AddHandler wait.Tick, Sub()
                                                           If Not CBool(loaded.GetValue(imp)) Then Exit Sub
                                                           wait.Stop()
-                                                          act(imp)
+                                                          ' An exception here would leave the modal loop without closing the
+                                                          ' dialog (Mono), so it is reported and the dialog closed.
+                                                          Try
+                                                              act(imp)
+                                                          Catch ex As Exception
+                                                              Console.Error.WriteLine(ex)
+                                                              imp.Close()
+                                                          End Try
                                                       End Sub
                                 wait.Start()
                             End Sub
@@ -197,6 +204,25 @@ Partial Public Class Scenarios
         Launcher.OnDialog = Sub(f) CType(f, Global.PatientDataManagement.Backup).Button_Restore.PerformClick()
         m.Button_Backup.PerformClick()
         Application.DoEvents()
+        Assert.Equal(2, m.DataGridView_Patients.Rows.Count)
+    End Sub
+
+    ''' <summary>
+    ''' The serial hand-held unit (port ttyUSB0, a pseudo-terminal): its transfer key is pressed
+    ''' (trigger file), the unit option reads all its patients, OK imports them.
+    ''' </summary>
+    Public Shared Sub ImportSerialUnit(main As Form)
+        Dim m = CType(main, Program)
+        Dim iListed As Integer = -1
+        OnImport(Sub(imp)
+                     File.WriteAllText("transfer", "")
+                     imp.RadioButton_Unit.PerformClick()
+                     iListed = imp.DataGridView_PatientList.Rows.Count
+                     imp.OK_Button.PerformClick()
+                 End Sub)
+        m.btn_Import.PerformClick()
+        Application.DoEvents()
+        Assert.Equal(2, iListed)
         Assert.Equal(2, m.DataGridView_Patients.Rows.Count)
     End Sub
 
