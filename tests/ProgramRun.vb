@@ -13,6 +13,9 @@ Public Class ProgramRun
         For Each sFile In {"PatientDataManagement.exe", "PatientDataManagement.pdb", "empty.mdb", "PatientDataManagement.Tests.exe", "xunit.assert.dll"}
             File.Copy(Path.Combine(sBuild, sFile), Path.Combine(Folder, sFile))
         Next
+        ' Mono's WinForms can throw from a form's finalizer after the program has ended (GDI+
+        ' InvalidParameter in a layout); the old policy keeps that from failing a finished run.
+        File.WriteAllText(FilePath("PatientDataManagement.Tests.exe.config"), "<configuration><runtime><legacyUnhandledExceptionPolicy enabled=""1""/></runtime></configuration>")
     End Sub
 
     Public Function FilePath(sName As String) As String
