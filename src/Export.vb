@@ -453,8 +453,9 @@ Public Class Export
         ' Write list of files into U12 header
         Dim subStrm As New FileStream(sExportFile, FileMode.Create, FileAccess.Write)
         ' FileMode.Create truncates any existing archive, which is why the overwrite prompt comes
-        ' first. StreamWriter writes UTF-8 without a byte-order mark.
-        Dim writer As New StreamWriter(subStrm)
+        ' first. StreamWriter writes UTF-8 without a byte-order mark; the header's lines end in CR LF
+        ' on every system, as the reader (Import.DecompressU12) counts them.
+        Dim writer As New StreamWriter(subStrm) With {.NewLine = vbCrLf}
         ' Header layout: the file count, then for each file its relative name and byte length on
         ' separate lines, all DAT files first and then all BMP files.
         writer.Write(Format(iAnzahlDateien, ""))
