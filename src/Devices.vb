@@ -6,7 +6,8 @@ Imports System.IO
 ''' </summary>
 Public Class Devices
 
-    Public Shared OEM_VENDORNAME As String = "OCULUS"
+    ' Set in PatientDataManagement_Load from the assembly name.
+    Public Shared OEM_VENDORNAME As String = ""
     Public Shared iDevicesCount As Integer = 26
 
     Public Structure sDevice
