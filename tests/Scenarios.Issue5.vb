@@ -6,16 +6,6 @@ Imports Program = PatientDataManagement.PatientDataManagement
 ''' <summary>Devices and the programs that call this one (issue 5).</summary>
 Partial Public Class Scenarios
 
-    Private Shared Sub AddPatient(m As Program, sLast As String, sFirst As String, sDOB As String, sID As String)
-        m.btn_NewPatient.PerformClick()
-        m.ed_LastName.Text = sLast
-        m.ed_FirstName.Text = sFirst
-        m.TextBox_DOB.Text = sDOB
-        m.ed_ID.Text = sID
-        m.btn_SavePatient.PerformClick()
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>Lets the program work until the condition holds (at most 30 s).</summary>
     Private Shared Sub WaitFor(condition As Func(Of Boolean))
         Dim sw = Stopwatch.StartNew()
@@ -30,7 +20,7 @@ Partial Public Class Scenarios
     ''' <summary>Device button, then with the examination selected, then a double-click on the patient.</summary>
     Public Shared Sub StartDeviceThreeWays(main As Form)
         Dim m = CType(main, Program)
-        AddPatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        TypePatient(m, "Muster", "Max", "02.03.1961", "ID42")
         m.btn_Device1.PerformClick()
         WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
         Assert.Equal("Topo", m.DataGridView_ExaminationList.Rows(0).Cells("Device").Value)
@@ -44,8 +34,8 @@ Partial Public Class Scenarios
     ''' <summary>F11 on two patients, the quit button pressed as soon as it shows.</summary>
     Public Shared Sub CallAllCancelled(main As Form)
         Dim m = CType(main, Program)
-        AddPatient(m, "Muster", "Max", "02.03.1961", "ID42")
-        AddPatient(m, "Beispiel", "Eva", "04.05.1970", "ID43")
+        TypePatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        TypePatient(m, "Beispiel", "Eva", "04.05.1970", "ID43")
         Launcher.OnDialog = Sub(f) f.AcceptButton.PerformClick()
         Dim quit As New Timer With {.Interval = 50}
         AddHandler quit.Tick, Sub()
@@ -100,7 +90,7 @@ Partial Public Class Scenarios
     ''' <summary>GDT orders for a known and a new patient dropped into the inbox.</summary>
     Public Shared Sub GdtInbox(main As Form)
         Dim m = CType(main, Program)
-        AddPatient(m, "Muster", "Max", "03.03.1961", "ID42")
+        TypePatient(m, "Muster", "Max", "03.03.1961", "ID42")
         DropGdt("Muster", "Max", "03031961", "ID42")
         WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
         DropGdt("Neu", "Nina", "24121980", "ID77")
