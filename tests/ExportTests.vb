@@ -11,7 +11,7 @@ Public Class ExportTests
     ''' Makes the patient Muster through the program and gives it one topography examination with
     ''' its bitmap, as a device program leaves them in the patient file and the bitmap folder.
     ''' </summary>
-    Private Shared Sub MakePatientWithExam(run As ProgramRun)
+    Private Shared Sub MakePatientWithExam(run As ProgramRun, Optional bitmap() As Byte = Nothing)
         run.Start("NewPatient")
         Dim sFile As String = Directory.GetFiles(run.Folder, "*.UDM", SearchOption.AllDirectories).Single()
         Dim exam(255) As Byte
@@ -27,7 +27,7 @@ Public Class ExportTests
             fs.Write(exam, 0, exam.Length)
         End Using
         Dim sBmpFolder As String = Path.ChangeExtension(Path.GetDirectoryName(sFile), ".BMP")
-        File.WriteAllBytes(Path.Combine(sBmpFolder, sBmp), Encoding.ASCII.GetBytes("BM bitmap of the examination"))
+        File.WriteAllBytes(Path.Combine(sBmpFolder, sBmp), If(bitmap, Encoding.ASCII.GetBytes("BM bitmap of the examination")))
     End Sub
 
     <Fact>
@@ -46,6 +46,48 @@ Public Class ExportTests
             Assert.StartsWith("2" & vbLf & "TOPO.DAT\", sU12.Replace(vbCr, ""))
             Assert.Contains("Muster", sU12)
             Assert.Contains("BM bitmap of the examination", sU12)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PeriDataAndGdtStartTheDeviceProgramWithThePatient()
+        Using run As New ProgramRun
+            MakePatientWithExam(run)
+            ' The device program records its arguments and the hand-over file it was given.
+            Dim sDev As String = run.FilePath("dev")
+            Directory.CreateDirectory(sDev)
+            File.WriteAllText(Path.Combine(sDev, "record.sh"), "#!/bin/sh" & vbLf & "echo ""$*"" >> runs.txt; cp ""$3/temp_pat.dat"" ""mode${10}.dat""" & vbLf)
+            Process.Start("chmod", "+x " & Path.Combine(sDev, "record.sh")).WaitForExit()
+            PatientTests.WriteSettings(run, "<Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "\record.sh</ProgramFile><DataPath>" & sDev & "</DataPath></Device3>")
+            run.Start("ExportPeriDataAndGdt")
+            Assert.Equal(2, File.ReadAllLines(Path.Combine(sDev, "runs.txt")).Length)
+            For Each sMode In {"1", "3"}
+                Assert.Contains("Muster", Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(sDev, "mode" & sMode & ".dat"))))
+            Next
+            Assert.False(File.Exists(Path.Combine(sDev, "temp_pat.dat")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnitExportCreatesThePatientOnTheUnitAndSendsItsExamination()
+        ' The bitmap as the import from the unit leaves it: names and birth date, the print
+        ' buffer (byte 7 = 1: sent), then the unit's seven blocks, its examination line at 16.
+        Dim bitmap(64 + 256 + 7 * 256 - 1) As Byte
+        bitmap(64 + 7) = 1
+        Encoding.ASCII.GetBytes("E;2024-03-14 10:20:30;1;1").CopyTo(bitmap, 64 + 256 + 16)
+        Using run As New ProgramRun
+            MakePatientWithExam(run, bitmap)
+            Dim sUnit As String = run.FilePath("unit.txt")
+            File.WriteAllLines(sUnit, {"P;4;Kurz;Karl;1955-04-03"})
+            PatientTests.WriteSettings(run, "<Communication><SerialPort>USB PARK</SerialPort></Communication>")
+            Try
+                Environment.SetEnvironmentVariable("PDM_USBUNIT", sUnit)
+                run.Start("ExportToUnit")
+            Finally
+                Environment.SetEnvironmentVariable("PDM_USBUNIT", Nothing)
+            End Try
+            Assert.Equal("", run.Messages())
+            Assert.Equal({"P;4;Kurz;Karl;1955-04-03", "P;5;Muster;Max;1961-02-03", "E;2024-03-14 10:20:30;1;1"}, File.ReadAllLines(sUnit))
         End Using
     End Sub
 

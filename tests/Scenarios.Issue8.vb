@@ -47,6 +47,33 @@ Partial Public Class Scenarios
         m.btn_Export.PerformClick()
     End Sub
 
+    ''' <summary>Export dialog, Other: PeriData, then GDT, each through the device program.</summary>
+    Public Shared Sub ExportPeriDataAndGdt(main As Form)
+        Dim m = CType(main, Program)
+        For Each iIndex In {0, 1}
+            SelectPatientWithExams(m)
+            Launcher.OnDialog = Sub(f)
+                                    Dim d = CType(f, ExportDialog)
+                                    d.RadioButton_Additional.PerformClick()
+                                    d.ComboBox_AdditionalExport.SelectedIndex = iIndex
+                                    d.OK_Button.PerformClick()
+                                End Sub
+            m.btn_Export.PerformClick()
+        Next
+    End Sub
+
+    ''' <summary>Export dialog: to the control unit (USB).</summary>
+    Public Shared Sub ExportToUnit(main As Form)
+        Dim m = CType(main, Program)
+        SelectPatientWithExams(m)
+        Launcher.OnDialog = Sub(f)
+                                Dim d = CType(f, ExportDialog)
+                                d.RadioButton_Unit.PerformClick()
+                                d.OK_Button.PerformClick()
+                            End Sub
+        m.btn_Export.PerformClick()
+    End Sub
+
     ''' <summary>
     ''' E-mail from the export dialog (MAPI format): it stops where the zip library refuses.
     ''' Behind that check, ExportToEmail sends the U12 it left in the temp folder by MAPI

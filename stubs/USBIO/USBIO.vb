@@ -2,8 +2,9 @@
 ' The program talks to the unit through two unmanaged buffers (pWriteBuffer,
 ' pReadBuffer) and Write(n) / Read(n, iRet). The unit is emulated: it holds the
 ' patient and examination records of the text file that the environment variable
-' PDM_USBUNIT names (README.md). Without that file no unit is found, PingOK is
-' False, Write sends nothing and Read returns False with 0 bytes.
+' PDM_USBUNIT names (README.md), and adds the patients and examinations sent to it.
+' Without that file no unit is found, PingOK is False, Write sends nothing and Read
+' returns False with 0 bytes.
 ' Records file, one line each:  P;<number>;<last name>;<first name>;<yyyy-MM-dd>
 ' followed by that patient's  E;<yyyy-MM-dd HH:mm:ss>;<eye 0/1>;<type bits>
 Imports System.Runtime.InteropServices
@@ -95,6 +96,9 @@ Public Class USBIO
     ' Answers waiting to be read, one block per Read.
     Private ReadOnly m_answers As New Queue(Of Byte())
     Private m_iPatient As Integer = -1
+    ' Data bytes of the examination blocks received so far, and the last name of a new patient.
+    Private ReadOnly m_received As New List(Of Byte)
+    Private m_sNewPatient As String
 
     Private Shared Function RecordsFile() As String
         Return Environment.GetEnvironmentVariable("PDM_USBUNIT")
@@ -112,14 +116,35 @@ Public Class USBIO
 
     ' Sends iCount bytes from pWriteBuffer; returns the number sent. Commands are
     ' &H10 'P' <command> [number high, low]: 0 count, 1 list, 2 examination count of a
-    ' patient, 3 its examinations, 4 the data blocks of one examination, 8 delete a patient.
+    ' patient, 3 its examinations, 4 the data blocks of one examination, 5 and 6 the last and
+    ' first name of a new patient (answered with its number), 8 delete a patient.
+    ' Examinations come in as packets &H1E <length> <line high, low> <60 data bytes>,
+    ' each block closed by &H1F <patient high, low> <0 for an examination's first block>; the
+    ' first data block leads with the examination's own line at 16, as command 4 sends it.
     Protected Overridable Function SendBytes(iCount As Integer) As Integer
         Dim cmd(iCount - 1) As Byte
         Marshal.Copy(pWriteBuffer, cmd, 0, iCount)
-        If iCount < 3 OrElse cmd(0) <> &H10 OrElse cmd(1) <> &H50 Then Return iCount
-        Dim iNumber As Integer = If(iCount >= 5, cmd(3) * 256 + cmd(4), 0)
+        If cmd(0) = &H1E Then
+            For p = 0 To iCount - 1 Step 64
+                m_received.AddRange(cmd.Skip(p + 4).Take(Math.Min(60, iCount - p - 4)))
+            Next
+            Return iCount
+        End If
         Dim lines As List(Of String) = IO.File.ReadAllLines(RecordsFile()).ToList()
         Dim patients = lines.Select(Function(l, i) New With {.Line = l, .Index = i}).Where(Function(x) x.Line.StartsWith("P;")).ToList()
+        If cmd(0) = &H1F AndAlso iCount >= 4 Then
+            Dim iAt As Integer = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = cmd(1) * 256 + cmd(2))
+            Dim e As String = Text.Encoding.ASCII.GetString(m_received.Skip(16).Take(200).ToArray()).Split(ChrW(0))(0)
+            If cmd(3) = 0 AndAlso iAt >= 0 AndAlso e.StartsWith("E;") Then
+                lines.Insert(If(iAt + 1 < patients.Count, patients(iAt + 1).Index, lines.Count), e)
+                IO.File.WriteAllLines(RecordsFile(), lines)
+            End If
+            m_received.Clear()
+            m_answers.Enqueue(New Byte(63) {})
+            Return iCount
+        End If
+        If iCount < 3 OrElse cmd(0) <> &H10 OrElse cmd(1) <> &H50 Then Return iCount
+        Dim iNumber As Integer = If(iCount >= 5, cmd(3) * 256 + cmd(4), 0)
         Select Case cmd(2)
             Case &H0
                 Dim answer(63) As Byte
@@ -164,6 +189,14 @@ Public Class USBIO
                     End If
                     m_answers.Enqueue(block)
                 Next
+            Case &H5
+                m_sNewPatient = DeviceText(cmd, 3) & ";"
+            Case &H6
+                Dim iNew As Integer = patients.Select(Function(x) CInt(x.Line.Split(";"c)(1))).DefaultIfEmpty(0).Max() + 1
+                lines.Add("P;" & iNew & ";" & m_sNewPatient & DeviceText(cmd, 3) & ";" &
+                          New Date(cmd(36) * 256 + cmd(37), cmd(35), cmd(34)).ToString("yyyy-MM-dd"))
+                IO.File.WriteAllLines(RecordsFile(), lines)
+                m_answers.Enqueue({CByte(iNew \ 256), CByte(iNew Mod 256)}.Concat(New Byte(61) {}).ToArray())
             Case &H8
                 Dim iAt As Integer = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = iNumber)
                 If iAt >= 0 Then
@@ -174,6 +207,11 @@ Public Class USBIO
                 End If
         End Select
         Return iCount
+    End Function
+
+    ' The zero-ended name (at most 30 characters) from offset iAt of a record.
+    Private Shared Function DeviceText(record() As Byte, iAt As Integer) As String
+        Return Text.Encoding.ASCII.GetString(record, iAt, 31).Split(ChrW(0))(0)
     End Function
 
     ' The examination lines of the patient at position iPatient of the list.
