@@ -92,18 +92,31 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub MailFromTheExportStopsAtTheLicenceAndSendsByMapi()
+    Public Sub MailFromTheExportAndCtrlClickStopAtTheLicenceAndSendByMapiAndSmtp()
         Using run As New ProgramRun
             MakePatientWithExam(run)
             File.Copy(Path.Combine(BuildFolder, "ocu32ext.exe"), run.FilePath("ocu32ext.exe"))
-            run.Start("ExportByMail")
+            Dim server As Process = Process.Start(New ProcessStartInfo("mono", "SmtpServer.exe """ & run.FilePath("mails") & """ 90 pdm secret") With {
+                .WorkingDirectory = BuildFolder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True})
+            Assert.StartsWith("SmtpServer: listening", server.StandardOutput.ReadLine())
+            Try
+                run.Start("ExportByMail")
+            Finally
+                server.StandardInput.WriteLine("stop")
+                If Not server.WaitForExit(10000) Then server.Kill()
+            End Try
             Dim sU12 As String = Directory.GetFiles(run.FilePath("tmp_file"), "*.U12").Single()
             Dim sOutboxes() As String = Directory.GetDirectories(run.FilePath("outbox")).OrderBy(Function(s) s).ToArray()
-            Assert.Equal(1, sOutboxes.Length)
+            Assert.Equal(2, sOutboxes.Length)
             Assert.Contains("Muster, Max", File.ReadAllText(Path.Combine(sOutboxes(0), "message.txt")))
+            Assert.Contains("following files:" & vbCrLf & vbCrLf & sU12, File.ReadAllText(Path.Combine(sOutboxes(1), "message.txt")))
             For Each sOutbox In sOutboxes
                 Assert.Equal(File.ReadAllBytes(sU12), File.ReadAllBytes(Path.Combine(sOutbox, Path.GetFileName(sU12))))
             Next
+            Dim sMail As String = File.ReadAllText(Directory.GetFiles(run.FilePath("mails"), "*.eml").Single())
+            Assert.Contains("To: doctor@localhost", sMail)
+            Assert.Contains("Muster, Max", sMail)
+            Assert.Contains("filename=" & Path.GetFileName(sU12), sMail)
         End Using
     End Sub
 

@@ -77,8 +77,9 @@ Partial Public Class Scenarios
     ''' <summary>
     ''' E-mail from the export dialog (MAPI format): it stops where the zip library refuses.
     ''' Behind that check, ExportToEmail sends the U12 it left in the temp folder by MAPI
-    ''' (ocu32ext.exe). (SMTP and the Ctrl+click file dialog do not run under the test harness
-    ''' with MONO_IOMAP; see README.)
+    ''' (ocu32ext.exe) and by SMTP (EmailDialog, to doctor@localhost). Ctrl+click on Export (mail
+    ''' chosen files) stops at the same check; behind it the chosen file goes by MAPI with the
+    ''' text that lists the files.
     ''' </summary>
     Public Shared Sub ExportByMail(main As Form)
         Dim m = CType(main, Program)
@@ -98,8 +99,49 @@ Partial Public Class Scenarios
 
         Dim sFile As String = Path.GetFullPath(Directory.GetFiles("tmp_file", "*.U12").Single())
         Assert.True(dialog.ExportToEmail(sFile), "MAPI")
+
+        PdmMain.GLB_Settings.bEmailFormat = MailFormat.SMTP
+        PdmMain.GLB_Settings.sEmailSMTPServer = "127.0.0.1"
+        PdmMain.GLB_Settings.sEmailSMTPFrom = "pdm@localhost"
+        PdmMain.GLB_Settings.boolEmailSMTPUseCredentials = True
+        PdmMain.GLB_Settings.sEmailSMTPUser = "pdm"
+        PdmMain.GLB_Settings.sEmailSMTPPwd = "secret"
+        Launcher.OnDialog = Sub(f)
+                                Dim d = CType(f, Global.PatientDataManagement.EmailDialog)
+                                d.ComboBox_To.Text = "doctor@localhost"
+                                d.OK_Button.PerformClick()
+                            End Sub
+        Assert.True(dialog.ExportToEmail(sFile), "SMTP")
+
+        ' Ctrl+click on Export: the file chosen is zipped first, and the zip library refuses.
+        PdmMain.GLB_Settings.bEmailFormat = MailFormat.MAPI
+        m.OpenFileDialog_SendFile.InitialDirectory = Path.GetDirectoryName(sFile)
+        Launcher.OnDialog = Sub(f)
+                                ' The file dialog's combo boxes, top down: folder, file name, file type.
+                                AllControls(f).OfType(Of ComboBox)().OrderBy(Function(c) c.Top).ElementAt(1).Text = Path.GetFileName(sFile)
+                                AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                            End Sub
+        HoldCtrl(True)
+        Try
+            Assert.Throws(Of System.ComponentModel.LicenseException)(Sub() m.btn_Export.PerformClick())
+        Finally
+            HoldCtrl(False)
+        End Try
+        Assert.True(New ExportDialog().ExportToEmail(sFile, True, {sFile}), "MAPI, chosen files")
     End Sub
 
+
+    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(child) AllControls(child).Concat({child}))
+    End Function
+
+    ''' <summary>Ctrl held down, in the key state Mono's X11 driver keeps for Control.ModifierKeys.</summary>
+    Private Shared Sub HoldCtrl(boolDown As Boolean)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Instance
+        Dim keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", flags).GetValue(Nothing)
+        Dim keyState = CType(keyboard.GetType().GetField("key_state_table", flags).GetValue(keyboard), Byte())
+        keyState(Keys.ControlKey) = If(boolDown, CByte(&H80), CByte(0))
+    End Sub
 
     ''' <summary>
     ''' With the Minetia settings made (in memory, as the settings dialog leaves them) and the
