@@ -83,6 +83,8 @@ Public Class ExportTests
             Try
                 Environment.SetEnvironmentVariable("PDM_USBUNIT", sUnit)
                 run.Start("ExportToUnit")
+                ' Sent again, the patient and its examination are found on the unit and not added twice.
+                run.Start("ExportToUnit")
             Finally
                 Environment.SetEnvironmentVariable("PDM_USBUNIT", Nothing)
             End Try
