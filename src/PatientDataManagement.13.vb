@@ -356,8 +356,8 @@ Partial Public Class PatientDataManagement
     ''' its value. Codes 1, 2 and 3 map to male, female and other; anything else shows as unknown. A
     ''' null value is left unformatted.
     ''' </summary>
-    Private Sub DataGridView_Patients_CellFormatting(sender As Object, e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles DataGridView_Patients.CellFormatting
-        If e.ColumnIndex = DataGridView_Patients.Columns("Sex").Index Then
+    Private Sub DataGridView_Patients_CellFormatting(sender As Object, e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles DataGridView_Patients.CellFormatting, DataGridView_SearchList.CellFormatting
+        If e.ColumnIndex = CType(sender, DataGridView).Columns("Sex").Index Then
             If e.Value IsNot Nothing Then
                 Select Case e.Value.ToString
                     Case "1"
@@ -489,24 +489,10 @@ Partial Public Class PatientDataManagement
 
     End Sub
     ''' <summary>
-    ''' The search list joins patients and examinations: Sex is labelled as in the patient grid and
-    ''' DateOfExam shows its date part as in the examination grid.
+    ''' The search list joins patients and examinations: DateOfExam shows its date part as in the
+    ''' examination grid (Sex is labelled by the patient grid's handler).
     ''' </summary>
     Private Sub DataGridView_SearchList_CellFormatting(sender As System.Object, e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles DataGridView_SearchList.CellFormatting
-        If e.ColumnIndex = DataGridView_SearchList.Columns("Sex").Index Then
-            If e.Value IsNot Nothing Then
-                Select Case e.Value.ToString
-                    Case "1"
-                        e.CellStyle.Format = Language.T(4008, "male")
-                    Case "2"
-                        e.CellStyle.Format = Language.T(4009, "female")
-                    Case "3"
-                        e.CellStyle.Format = Language.T(4011, "other")
-                    Case Else
-                        e.CellStyle.Format = Language.T(4010, "unknown")
-                End Select
-            End If
-        End If
         If e.ColumnIndex = DataGridView_SearchList.Columns("DateOfExam").Index AndAlso e.Value IsNot DBNull.Value Then
             Dim sdt As Date
             sdt = e.Value

@@ -131,12 +131,23 @@ Public Class USBIO
             Return iCount
         End If
         Dim lines As List(Of String) = IO.File.ReadAllLines(RecordsFile()).ToList()
-        Dim patients = lines.Select(Function(l, i) New With {.Line = l, .Index = i}).Where(Function(x) x.Line.StartsWith("P;")).ToList()
+        Dim patients = lines.Select(Function(l, i) New With {.Line = l, .Index = i}).Where(Function(x) x.Line.StartsWith("P;")).
+            Select(Function(x) New With {x.Line, x.Index, .Number = CInt(x.Line.Split(";"c)(1))}).ToList()
+        ' The position in the list of the patient with number n (-1: none), and the line after
+        ' the last line of the patient at position iAt.
+        Dim Find = Function(n As Integer) patients.FindIndex(Function(x) x.Number = n)
+        Dim EndOf = Function(iAt As Integer) If(iAt + 1 < patients.Count, patients(iAt + 1).Index, lines.Count)
+        ' The examination lines of the patient at position m_iPatient.
+        Dim Exams = Function() As List(Of String)
+                        If m_iPatient < 0 Then Return New List(Of String)
+                        Dim iFirst As Integer = patients(m_iPatient).Index + 1
+                        Return lines.GetRange(iFirst, EndOf(m_iPatient) - iFirst).Where(Function(l) l.StartsWith("E;")).ToList()
+                    End Function
         If cmd(0) = &H1F AndAlso iCount >= 4 Then
-            Dim iAt As Integer = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = cmd(1) * 256 + cmd(2))
+            Dim iAt As Integer = Find(cmd(1) * 256 + cmd(2))
             Dim e As String = Text.Encoding.ASCII.GetString(m_received.Skip(16).Take(200).ToArray()).Split(ChrW(0))(0)
             If cmd(3) = 0 AndAlso iAt >= 0 AndAlso e.StartsWith("E;") Then
-                lines.Insert(If(iAt + 1 < patients.Count, patients(iAt + 1).Index, lines.Count), e)
+                lines.Insert(EndOf(iAt), e)
                 IO.File.WriteAllLines(RecordsFile(), lines)
             End If
             m_received.Clear()
@@ -155,20 +166,20 @@ Public Class USBIO
                     Dim f() As String = p.Line.Split(";"c)
                     Dim d As Date = Date.Parse(f(4), Globalization.CultureInfo.InvariantCulture)
                     Dim rec(127) As Byte
-                    rec(3) = CByte(CInt(f(1)) \ 256) : rec(4) = CByte(CInt(f(1)) Mod 256)
+                    rec(3) = CByte(p.Number \ 256) : rec(4) = CByte(p.Number Mod 256)
                     Text.Encoding.ASCII.GetBytes(f(2), 0, Math.Min(31, f(2).Length), rec, 5)
                     rec(50) = CByte(d.Day) : rec(51) = CByte(d.Month) : rec(52) = CByte(d.Year \ 256) : rec(53) = CByte(d.Year Mod 256)
                     Text.Encoding.ASCII.GetBytes(f(3), 0, Math.Min(31, f(3).Length), rec, 69)
                     m_answers.Enqueue(rec)
                 Next
             Case &H2
-                m_iPatient = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = iNumber)
+                m_iPatient = Find(iNumber)
                 Dim answer(63) As Byte
-                Dim iExams As Integer = Exams(lines, patients, m_iPatient).Count
+                Dim iExams As Integer = Exams().Count
                 answer(0) = CByte(iExams \ 256) : answer(1) = CByte(iExams Mod 256)
                 m_answers.Enqueue(answer)
             Case &H3
-                For Each e In Exams(lines, patients, m_iPatient)
+                For Each e In Exams()
                     Dim f() As String = e.Split(";"c)
                     Dim d As Date = Date.Parse(f(1), Globalization.CultureInfo.InvariantCulture)
                     Dim rec(63) As Byte
@@ -184,7 +195,7 @@ Public Class USBIO
                     Dim block(255) As Byte
                     If j = 1 Then
                         block(9) = 1
-                        Dim e As String = Exams(lines, patients, m_iPatient)(iNumber)
+                        Dim e As String = Exams()(iNumber)
                         Text.Encoding.ASCII.GetBytes(e, 0, Math.Min(200, e.Length), block, 16)
                     End If
                     m_answers.Enqueue(block)
@@ -192,17 +203,15 @@ Public Class USBIO
             Case &H5
                 m_sNewPatient = DeviceText(cmd, 3) & ";"
             Case &H6
-                Dim iNew As Integer = patients.Select(Function(x) CInt(x.Line.Split(";"c)(1))).DefaultIfEmpty(0).Max() + 1
+                Dim iNew As Integer = patients.Select(Function(x) x.Number).DefaultIfEmpty(0).Max() + 1
                 lines.Add("P;" & iNew & ";" & m_sNewPatient & DeviceText(cmd, 3) & ";" &
                           New Date(cmd(36) * 256 + cmd(37), cmd(35), cmd(34)).ToString("yyyy-MM-dd"))
                 IO.File.WriteAllLines(RecordsFile(), lines)
                 m_answers.Enqueue({CByte(iNew \ 256), CByte(iNew Mod 256)}.Concat(New Byte(61) {}).ToArray())
             Case &H8
-                Dim iAt As Integer = patients.FindIndex(Function(x) CInt(x.Line.Split(";"c)(1)) = iNumber)
+                Dim iAt As Integer = Find(iNumber)
                 If iAt >= 0 Then
-                    Dim iFirst As Integer = patients(iAt).Index
-                    Dim iEnd As Integer = If(iAt + 1 < patients.Count, patients(iAt + 1).Index, lines.Count)
-                    lines.RemoveRange(iFirst, iEnd - iFirst)
+                    lines.RemoveRange(patients(iAt).Index, EndOf(iAt) - patients(iAt).Index)
                     IO.File.WriteAllLines(RecordsFile(), lines)
                 End If
         End Select
@@ -212,18 +221,6 @@ Public Class USBIO
     ' The zero-ended name (at most 30 characters) from offset iAt of a record.
     Private Shared Function DeviceText(record() As Byte, iAt As Integer) As String
         Return Text.Encoding.ASCII.GetString(record, iAt, 31).Split(ChrW(0))(0)
-    End Function
-
-    ' The examination lines of the patient at position iPatient of the list.
-    Private Shared Function Exams(lines As List(Of String), patients As IEnumerable(Of Object), iPatient As Integer) As List(Of String)
-        Dim result As New List(Of String)
-        If iPatient < 0 Then Return result
-        Dim p As Object = patients(iPatient)
-        For i = CInt(p.Index) + 1 To lines.Count - 1
-            If lines(i).StartsWith("P;") Then Exit For
-            If lines(i).StartsWith("E;") Then result.Add(lines(i))
-        Next
-        Return result
     End Function
 
     ' Fills pReadBuffer with up to iCount bytes; returns the number received.
