@@ -5,16 +5,14 @@ Imports Xunit
 Public Class DeviceTests
 
     ''' <summary>go.xml with device 3 ("Topo") run by the device stand-in in dev/, and more
-    ''' settings. Written as GO.XML too: ReadIniFile tests for go.xml but opens GO.XML.</summary>
+    ''' settings.</summary>
     Friend Shared Sub SetDevice(run As ProgramRun, Optional sMore As String = "")
         Dim sDev As String = run.FilePath("dev")
         Directory.CreateDirectory(sDev)
         Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(DeviceTests).Assembly.CodeBase).LocalPath)
         File.Copy(Path.Combine(sBuild, "Device.exe"), Path.Combine(sDev, "Device.exe"))
-        Dim sXml As String = "<configuration><Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "/Device.exe</ProgramFile><DataPath>" & sDev &
-            "</DataPath><CommandlineParameter>DEVICE=3</CommandlineParameter></Device3>" & sMore & "</configuration>"
-        File.WriteAllText(run.FilePath("go.xml"), sXml)
-        File.WriteAllText(run.FilePath("GO.XML"), sXml)
+        PatientTests.WriteSettings(run, "<Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "/Device.exe</ProgramFile><DataPath>" & sDev &
+            "</DataPath><CommandlineParameter>DEVICE=3</CommandlineParameter></Device3>" & sMore)
     End Sub
 
     ''' <summary>Rows of a table in catalog.mdb (an SQLite file here).</summary>
@@ -114,9 +112,7 @@ Public Class DeviceTests
         Using run As New ProgramRun, restored As New ProgramRun
             SetDevice(run, "<Device4><ProgramFile>" & run.FilePath("dev") & "/Missing.exe</ProgramFile><DataPath>" & run.FilePath("dev") &
                       "</DataPath></Device4><ImportExport><BackupFolder>" & run.FilePath("backup") & "</BackupFolder></ImportExport>")
-            For Each sName In {"go.xml", "GO.XML"}
-                File.WriteAllText(run.FilePath(sName), File.ReadAllText(run.FilePath(sName)).Replace("<Enabled>True", "<Enabled>False"))
-            Next
+            File.WriteAllText(run.FilePath("go.xml"), File.ReadAllText(run.FilePath("go.xml")).Replace("<Enabled>True", "<Enabled>False"))
             run.Start("Nothing_", ":SCAN_DEVICES")
             Dim sSettings As String = File.ReadAllText(run.FilePath("go.xml"))
             Assert.Matches("<Device3>\s*<Enabled>True<", sSettings)

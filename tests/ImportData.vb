@@ -29,8 +29,7 @@ Friend Module ImportData
         WritePatient(Path.Combine(sFolder, "TOPO.DAT"), "BBBBBBBB.B72", sPrefix & "Berg", "Bernd", #7/1/1972#, 1)
     End Sub
 
-    ''' <summary>A go.xml with the given settings: "Section/Name", value, ...; the rest keeps its default
-    ''' (written as GO.XML too: ReadIniFile tests for go.xml but opens GO.XML).</summary>
+    ''' <summary>A go.xml with the given settings: "Section/Name", value, ...; the rest keeps its default.</summary>
     Sub WriteSettings(run As ProgramRun, ParamArray pairs() As String)
         Dim doc As New XElement("configuration")
         For i = 0 To pairs.Length - 1 Step 2
@@ -43,7 +42,6 @@ Friend Module ImportData
             section.Add(New XElement(parts(1), pairs(i + 1)))
         Next
         doc.Save(run.FilePath("go.xml"))
-        doc.Save(run.FilePath("GO.XML"))
     End Sub
 
     ''' <summary>The main data folder and bitmap folder the tests name in go.xml.</summary>

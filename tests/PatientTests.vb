@@ -4,17 +4,13 @@ Imports Xunit
 ''' <summary>Patients and examinations (J4 to J9, J25): each starts from three typed-in patients.</summary>
 Public Class PatientTests
 
-    ''' <summary>
-    ''' go.xml with these sections. The program looks for go.xml and reads GO.XML, and Mono's
-    ''' file names are case-sensitive, so both are written.
-    ''' </summary>
+    ''' <summary>go.xml with these sections.</summary>
     Friend Shared Sub WriteSettings(run As ProgramRun, sSections As String)
-        For Each sName In {"go.xml", "GO.XML"}
-            File.WriteAllText(run.FilePath(sName), "<configuration>" & sSections & "</configuration>")
-        Next
+        File.WriteAllText(run.FilePath("go.xml"), "<configuration>" & sSections & "</configuration>")
     End Sub
 
-    Private Shared Function Made() As ProgramRun
+    ''' <summary>A program folder where the three patients of MakePatients were typed in.</summary>
+    Friend Shared Function Made() As ProgramRun
         Dim run As New ProgramRun
         ' The Clear button shows only when starting without a patient is allowed.
         WriteSettings(run, "<Misc><AllowStartupWithoutPatient>True</AllowStartupWithoutPatient></Misc>")

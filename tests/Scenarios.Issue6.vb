@@ -34,11 +34,15 @@ Partial Public Class Scenarios
                             End Sub
     End Sub
 
-    ''' <summary>Import dialog on the folder of the settings: both listed patients are imported with OK.</summary>
-    Public Shared Sub ImportFolder(main As Form)
+    ''' <summary>
+    ''' Import dialog: after chooseSource (if any; else the folder of the settings), both listed
+    ''' patients are imported with OK.
+    ''' </summary>
+    Private Shared Sub ImportTwo(main As Form, Optional chooseSource As Action(Of ImportDialog) = Nothing)
         Dim m = CType(main, Program)
         Dim iListed As Integer = -1
         OnImport(Sub(imp)
+                     If chooseSource IsNot Nothing Then chooseSource(imp)
                      iListed = imp.DataGridView_PatientList.Rows.Count
                      imp.OK_Button.PerformClick()
                  End Sub)
@@ -46,6 +50,11 @@ Partial Public Class Scenarios
         Application.DoEvents()
         Assert.Equal(2, iListed)
         Assert.Equal(2, m.DataGridView_Patients.Rows.Count)
+    End Sub
+
+    ''' <summary>Import dialog on the folder of the settings.</summary>
+    Public Shared Sub ImportFolder(main As Form)
+        ImportTwo(main)
     End Sub
 
     ''' <summary>
@@ -95,18 +104,10 @@ Partial Public Class Scenarios
 
     ''' <summary>The file source given a file, as the U12 command line gives it; both patients listed and imported.</summary>
     Private Shared Sub ImportFile(main As Form, sFile As String)
-        Dim m = CType(main, Program)
-        Dim iListed As Integer = -1
-        OnImport(Sub(imp)
-                     imp.sAutoImportU12file = sFile
-                     imp.RadioButton_U12.PerformClick()
-                     iListed = imp.DataGridView_PatientList.Rows.Count
-                     imp.OK_Button.PerformClick()
-                 End Sub)
-        m.btn_Import.PerformClick()
-        Application.DoEvents()
-        Assert.Equal(2, iListed)
-        Assert.Equal(2, m.DataGridView_Patients.Rows.Count)
+        ImportTwo(main, Sub(imp)
+                            imp.sAutoImportU12file = sFile
+                            imp.RadioButton_U12.PerformClick()
+                        End Sub)
     End Sub
 
     ''' <summary>A ZIP source stops at the zip library's licence refusal; the dialog is then cancelled.</summary>
@@ -161,19 +162,15 @@ Partial Public Class Scenarios
     ''' <summary>Ctrl+click on Import: the bulk import dialog imports every subfolder of the settings' folder.</summary>
     Public Shared Sub BulkImport(main As Form)
         Dim m = CType(main, Program)
-        ' The user holds Ctrl: Mono's X11 keyboard state, which Control.ModifierKeys reads.
-        Dim driver = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetField("driver", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim keyboard = driver.GetType().GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim keys() As Byte = CType(keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(keyboard), Byte())
         Dim sSource As String = ""
         Launcher.OnDialog = Sub(f)
                                 Dim bulk = CType(f, Global.PatientDataManagement.frm_BulkImport)
                                 sSource = bulk.TextBox_Source.Text
                                 bulk.Button_Import.PerformClick()
                             End Sub
-        keys(&H11) = &H80
+        HoldCtrl(True)
         m.btn_Import.PerformClick()
-        keys(&H11) = 0
+        HoldCtrl(False)
         Application.DoEvents()
         Assert.Equal(Path.GetFullPath("BULK"), sSource)
         Assert.Equal(3, m.DataGridView_Patients.Rows.Count)
@@ -212,18 +209,10 @@ Partial Public Class Scenarios
     ''' (trigger file), the unit option reads all its patients, OK imports them.
     ''' </summary>
     Public Shared Sub ImportSerialUnit(main As Form)
-        Dim m = CType(main, Program)
-        Dim iListed As Integer = -1
-        OnImport(Sub(imp)
-                     File.WriteAllText("transfer", "")
-                     imp.RadioButton_Unit.PerformClick()
-                     iListed = imp.DataGridView_PatientList.Rows.Count
-                     imp.OK_Button.PerformClick()
-                 End Sub)
-        m.btn_Import.PerformClick()
-        Application.DoEvents()
-        Assert.Equal(2, iListed)
-        Assert.Equal(2, m.DataGridView_Patients.Rows.Count)
+        ImportTwo(main, Sub(imp)
+                            File.WriteAllText("transfer", "")
+                            imp.RadioButton_Unit.PerformClick()
+                        End Sub)
     End Sub
 
 End Class

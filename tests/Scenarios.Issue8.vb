@@ -22,56 +22,49 @@ Partial Public Class Scenarios
         Assert.True(m.DataGridView_ExaminationList.Rows.Count > 0, "no examination listed")
     End Sub
 
+    ''' <summary>Selects the patient, opens the export dialog and lets fill choose and click.</summary>
+    Private Shared Sub ExportSelected(m As Program, fill As Action(Of ExportDialog))
+        SelectPatientWithExams(m)
+        Launcher.OnDialog = Sub(f) fill(CType(f, ExportDialog))
+        m.btn_Export.PerformClick()
+    End Sub
+
     ''' <summary>Export dialog: anonymous to the folder "export", then to the single file "export/one.U12".</summary>
     Public Shared Sub ExportFolderAndOneFile(main As Form)
         Dim m = CType(main, Program)
-        SelectPatientWithExams(m)
         Dim sFolder As String = Path.Combine(Environment.CurrentDirectory, "export")
         Directory.CreateDirectory(sFolder)
-        Launcher.OnDialog = Sub(f)
-                                Dim d = CType(f, ExportDialog)
-                                d.TextBox_Path.Text = sFolder
-                                d.RadioButton_Folder.PerformClick()
-                                d.CheckBox_ArnoNym.Checked = True
-                                d.OK_Button.PerformClick()
-                            End Sub
-        m.btn_Export.PerformClick()
-        SelectPatientWithExams(m)
-        Launcher.OnDialog = Sub(f)
-                                Dim d = CType(f, ExportDialog)
-                                d.RadioButton_U12.PerformClick()
-                                d.TextBox_Path.Text = Path.Combine(sFolder, "one.U12")
-                                d.CheckBox_ArnoNym.Checked = False
-                                d.OK_Button.PerformClick()
-                            End Sub
-        m.btn_Export.PerformClick()
+        ExportSelected(m, Sub(d)
+                              d.TextBox_Path.Text = sFolder
+                              d.RadioButton_Folder.PerformClick()
+                              d.CheckBox_ArnoNym.Checked = True
+                              d.OK_Button.PerformClick()
+                          End Sub)
+        ExportSelected(m, Sub(d)
+                              d.RadioButton_U12.PerformClick()
+                              d.TextBox_Path.Text = Path.Combine(sFolder, "one.U12")
+                              d.CheckBox_ArnoNym.Checked = False
+                              d.OK_Button.PerformClick()
+                          End Sub)
     End Sub
 
     ''' <summary>Export dialog, Other: PeriData, then GDT, each through the device program.</summary>
     Public Shared Sub ExportPeriDataAndGdt(main As Form)
-        Dim m = CType(main, Program)
         For Each iIndex In {0, 1}
-            SelectPatientWithExams(m)
-            Launcher.OnDialog = Sub(f)
-                                    Dim d = CType(f, ExportDialog)
-                                    d.RadioButton_Additional.PerformClick()
-                                    d.ComboBox_AdditionalExport.SelectedIndex = iIndex
-                                    d.OK_Button.PerformClick()
-                                End Sub
-            m.btn_Export.PerformClick()
+            ExportSelected(CType(main, Program), Sub(d)
+                                                     d.RadioButton_Additional.PerformClick()
+                                                     d.ComboBox_AdditionalExport.SelectedIndex = iIndex
+                                                     d.OK_Button.PerformClick()
+                                                 End Sub)
         Next
     End Sub
 
     ''' <summary>Export dialog: to the control unit (USB).</summary>
     Public Shared Sub ExportToUnit(main As Form)
-        Dim m = CType(main, Program)
-        SelectPatientWithExams(m)
-        Launcher.OnDialog = Sub(f)
-                                Dim d = CType(f, ExportDialog)
-                                d.RadioButton_Unit.PerformClick()
-                                d.OK_Button.PerformClick()
-                            End Sub
-        m.btn_Export.PerformClick()
+        ExportSelected(CType(main, Program), Sub(d)
+                                                 d.RadioButton_Unit.PerformClick()
+                                                 d.OK_Button.PerformClick()
+                                             End Sub)
     End Sub
 
     ''' <summary>
@@ -84,18 +77,16 @@ Partial Public Class Scenarios
     Public Shared Sub ExportByMail(main As Form)
         Dim m = CType(main, Program)
         PdmMain.GLB_Settings.bEmailFormat = MailFormat.MAPI
-        SelectPatientWithExams(m)
         Dim dialog As ExportDialog = Nothing
-        Launcher.OnDialog = Sub(f)
-                                dialog = CType(f, ExportDialog)
-                                dialog.RadioButton_Email.PerformClick()
-                                ' Under Mono an exception from a user's click ends the program;
-                                ' from this timer it comes here, and the dialog is cancelled.
-                                Dim ex = Assert.Throws(Of System.ComponentModel.LicenseException)(Sub() dialog.OK_Button.PerformClick())
-                                Assert.Contains("not licensed", ex.Message)
-                                dialog.DialogResult = DialogResult.Cancel
-                            End Sub
-        m.btn_Export.PerformClick()
+        ExportSelected(m, Sub(d)
+                              dialog = d
+                              d.RadioButton_Email.PerformClick()
+                              ' Under Mono an exception from a user's click ends the program;
+                              ' from this timer it comes here, and the dialog is cancelled.
+                              Dim ex = Assert.Throws(Of System.ComponentModel.LicenseException)(Sub() d.OK_Button.PerformClick())
+                              Assert.Contains("not licensed", ex.Message)
+                              d.DialogResult = DialogResult.Cancel
+                          End Sub)
 
         Dim sFile As String = Path.GetFullPath(Directory.GetFiles("tmp_file", "*.U12").Single())
         Assert.True(dialog.ExportToEmail(sFile), "MAPI")
@@ -134,14 +125,6 @@ Partial Public Class Scenarios
     Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(child) AllControls(child).Concat({child}))
     End Function
-
-    ''' <summary>Ctrl held down, in the key state Mono's X11 driver keeps for Control.ModifierKeys.</summary>
-    Private Shared Sub HoldCtrl(boolDown As Boolean)
-        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Instance
-        Dim keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", flags).GetValue(Nothing)
-        Dim keyState = CType(keyboard.GetType().GetField("key_state_table", flags).GetValue(keyboard), Byte())
-        keyState(Keys.ControlKey) = If(boolDown, CByte(&H80), CByte(0))
-    End Sub
 
     ''' <summary>
     ''' With the Minetia settings made (in memory, as the settings dialog leaves them) and the

@@ -10,6 +10,14 @@ Partial Public Class Scenarios
         GetType(Control).GetMethod(sOn, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    ''' <summary>Ctrl held down, in the key state Mono's X11 driver keeps for Control.ModifierKeys.</summary>
+    Friend Shared Sub HoldCtrl(boolDown As Boolean)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Instance
+        Dim keyboard As Object = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", flags).GetValue(Nothing)
+        Dim keyState = CType(keyboard.GetType().GetField("key_state_table", flags).GetValue(keyboard), Byte())
+        keyState(Keys.ControlKey) = If(boolDown, CByte(&H80), CByte(0))
+    End Sub
+
     Public Shared Sub Nothing_(main As Form)
     End Sub
 

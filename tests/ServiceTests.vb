@@ -4,16 +4,9 @@ Imports Xunit
 ''' <summary>Examinations, databases and service functions (J9 to J11).</summary>
 Public Class ServiceTests
 
-    Private Shared Function Made() As ProgramRun
-        Dim run As New ProgramRun
-        PatientTests.WriteSettings(run, "<Misc><AllowStartupWithoutPatient>True</AllowStartupWithoutPatient></Misc>")
-        run.Start("MakePatients")
-        Return run
-    End Function
-
     <Fact>
     Public Sub DeleteExaminationAndColumnsKept()
-        Using run = Made()
+        Using run = PatientTests.Made()
             run.Start("DeleteExamAndColumns")
             Assert.Contains("Delete the marked examination?", run.Messages())
             Assert.Contains("| examinations deleted | SUCCESS", run.AuditLog())
@@ -33,7 +26,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub DatabasesSwitchedAndWatched()
-        Using run = Made()
+        Using run = PatientTests.Made()
             Dim sSecond As String = SecondDatabase(run)
             PatientTests.WriteSettings(run, sSecond)
             run.Start("SwitchDatabase")
@@ -53,7 +46,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub OrphanedDeviceDataGoesToTheChosenDatabase()
-        Using run = Made()
+        Using run = PatientTests.Made()
             DeviceTests.SetDevice(run, SecondDatabase(run))
             run.Start("OrphanedData")
             Assert.Single(Directory.GetFiles(run.FilePath("db2/DATA")))
@@ -62,7 +55,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub ServiceFunctionsAfterLUS()
-        Using run = Made()
+        Using run = PatientTests.Made()
             run.Start("ServiceKeys")
             Assert.Contains("FileName = ", run.Messages())
             Assert.Contains("Clear IDs of all patients?", run.Messages())
@@ -71,7 +64,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub DuplicatesMergedAndListRebuilt()
-        Using run = Made()
+        Using run = PatientTests.Made()
             run.Start("MergeAndRebuild")
             Assert.Contains("Rebuild database?", run.Messages())
             Assert.Contains("Finished", run.Messages())
