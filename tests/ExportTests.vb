@@ -80,16 +80,25 @@ Public Class ExportTests
             Dim sUnit As String = run.FilePath("unit.txt")
             File.WriteAllLines(sUnit, {"P;4;Kurz;Karl;1955-04-03"})
             PatientTests.WriteSettings(run, "<Communication><SerialPort>USB PARK</SerialPort></Communication>")
-            Try
-                Environment.SetEnvironmentVariable("PDM_USBUNIT", sUnit)
-                run.Start("ExportToUnit")
-                ' Sent again, the patient and its examination are found on the unit and not added twice.
-                run.Start("ExportToUnit")
-            Finally
-                Environment.SetEnvironmentVariable("PDM_USBUNIT", Nothing)
-            End Try
+            run.Variables("PDM_USBUNIT") = sUnit
+            run.Start("ExportToUnit")
+            ' Sent again, the patient and its examination are found on the unit and not added twice.
+            run.Start("ExportToUnit")
             Assert.Equal("", run.Messages())
             Assert.Equal({"P;4;Kurz;Karl;1955-04-03", "P;5;Muster;Max;1961-02-03", "E;2024-03-14 10:20:30;1;1"}, File.ReadAllLines(sUnit))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SerialUnitExportSendsBothPatientsWithTheirExaminations()
+        Using run As New ProgramRun
+            WriteTwoPatients(run.FilePath("SOURCE"))
+            WriteSettings(run, DataSettings(run).Concat({"ImportExport/ImportExportFolder", run.FilePath("SOURCE"), "ImportExport/ExportFormat", "0", "Communication/SerialPort", run.FilePath("ttyS0")}).ToArray())
+            run.Start("ImportFolder")
+            File.WriteAllLines(run.FilePath("unit.txt"), {"P;4;Kurz;Karl;1955-04-03"})
+            RunWithSerialUnit(run, run.FilePath("ttyS0"), "ExportAllToSerialUnit")
+            Assert.Equal({"P;4;Kurz;Karl;1955-04-03", "P;5;Berg;Bernd;1972-07-01", "E;2024-05-01 10:01:00;1",
+                          "P;6;Adler;Anna;1961-03-02", "E;2024-05-01 10:01:00;1", "E;2024-05-02 10:02:00;0"}, File.ReadAllLines(run.FilePath("unit.txt")))
         End Using
     End Sub
 

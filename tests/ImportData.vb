@@ -6,7 +6,8 @@ Friend Module ImportData
     ''' <summary>
     ''' A patient file: the program's own 1024-byte header (TempPat.GeneratePatientFile), then one
     ''' 256-byte one-page record per examination of device 19 (no bitmaps): page count at 6, device
-    ''' at 9, eye at 10, day, month and year at 11..13, time at 28..30.
+    ''' at 9, eye at 10, day, month and year at 11..13, time at 28..30; at 128 the record of the
+    ''' hand-held unit, as the import from it leaves it (eye at 8, date at 22..25, time at 40..42).
     ''' </summary>
     Sub WritePatient(sFolder As String, sFile As String, sLast As String, sFirst As String, dDOB As Date, iExams As Integer, Optional sID As String = "")
         Directory.CreateDirectory(sFolder)
@@ -18,6 +19,8 @@ Friend Module ImportData
                 rec(6) = 1 : rec(9) = 19 : rec(10) = CByte(i Mod 2 + 1)
                 rec(11) = CByte(i) : rec(12) = 5 : rec(13) = 24 : rec(14) = 20
                 rec(28) = 10 : rec(29) = CByte(i) : rec(30) = 0
+                rec(132) = 1 : rec(136) = CByte(i Mod 2) : rec(150) = CByte(i) : rec(151) = 5 : rec(152) = 2024 Mod 256 : rec(153) = 2024 \ 256
+                rec(168) = 10 : rec(169) = CByte(i)
                 fs.Write(rec, 0, 256)
             Next
         End Using
@@ -27,6 +30,30 @@ Friend Module ImportData
     Sub WriteTwoPatients(sFolder As String, Optional sPrefix As String = "")
         WritePatient(Path.Combine(sFolder, "TOPO.DAT"), "AAAAAAAA.A61", sPrefix & "Adler", "Anna", #3/2/1961#, 2)
         WritePatient(Path.Combine(sFolder, "TOPO.DAT"), "BBBBBBBB.B72", sPrefix & "Berg", "Bernd", #7/1/1972#, 1)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the scenario with the serial hand-held unit (stubs/HandheldUnit) on one end of a socat
+    ''' pseudo-terminal pair, its records in unit.txt, and the program on the other end, sPort,
+    ''' started with the modem-line stand-in (stubs/PtyModemLines).
+    ''' </summary>
+    Sub RunWithSerialUnit(run As ProgramRun, sPort As String, sScenario As String)
+        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ImportData).Assembly.CodeBase).LocalPath)
+        Using socat = Process.Start("socat", "pty,raw,echo=0,link=" & run.FilePath("unit") & " pty,raw,echo=0,link=" & sPort)
+            Dim t0 = Date.Now
+            While Not File.Exists(sPort) AndAlso (Date.Now - t0).TotalSeconds < 10
+                Threading.Thread.Sleep(50)
+            End While
+            Using unit = Process.Start("mono", Path.Combine(sBuild, "HandheldUnit.exe") & " " & run.FilePath("unit") & " " & run.FilePath("unit.txt") & " " & run.FilePath("transfer"))
+                Try
+                    run.Variables("LD_PRELOAD") = Path.Combine(sBuild, "ptymodemlines.so")
+                    run.Start(sScenario)
+                Finally
+                    unit.Kill()
+                    socat.Kill()
+                End Try
+            End Using
+        End Using
     End Sub
 
     ''' <summary>A go.xml with the given settings: "Section/Name", value, ...; the rest keeps its default.</summary>

@@ -65,18 +65,15 @@ Public Class ImportTests
             File.WriteAllLines(sUnit, {"P;1;Kurz;Karl;1955-04-03", "E;2024-05-06 07:08:09;1;3", "E;2024-05-07 08:09:10;0;1",
                                        "P;26;Lang;Lisa;1966-11-12", "E;2024-05-08 09:10:11;1;2"})
             Settings(run, "Communication/SerialPort", "USB PARK")
-            Try
-                Environment.SetEnvironmentVariable("PDM_USBUNIT", sUnit)
-                run.Start("ImportUsbUnit")
-            Finally
-                Environment.SetEnvironmentVariable("PDM_USBUNIT", Nothing)
-            End Try
+            run.Variables("PDM_USBUNIT") = sUnit
+            run.Start("ImportUsbUnit")
             Assert.Equal("2,1", File.ReadAllText(run.FilePath("listed.txt")))
             Assert.DoesNotContain("Lang", File.ReadAllText(sUnit))
             Assert.Equal("Kurz", Sql(run, "SELECT LastName FROM tblPatient"))
             Assert.Equal("2", Sql(run, "SELECT COUNT(*) FROM tblExamination"))
 
             ' Without the unit the program says so and lists nothing.
+            run.Variables.Remove("PDM_USBUNIT")
             run.Start("ImportUsbUnit")
             Assert.Contains("Be sure that the device is connected to the PC.", run.Messages())
             Assert.Equal("0", File.ReadAllText(run.FilePath("listed.txt")))
@@ -127,30 +124,15 @@ Public Class ImportTests
         End Using
     End Sub
 
-    ' Blocked: Mono's SerialPort.Open sets the RTS line (ioctl TIOCMGET), which a pseudo-terminal
-    ' refuses ("Inappropriate ioctl for device"), so the program cannot open the socat end.
-    <Fact(Skip:="Mono's SerialPort cannot open a pseudo-terminal (TIOCMGET)")>
+    <Fact>
     Public Sub SerialHandheldUnitTransfersAllPatients()
         Using run As New ProgramRun
             File.WriteAllLines(run.FilePath("unit.txt"), {"P;1;Kurz;Karl;1955-04-03", "E;2024-05-06 07:08:09;1", "E;2024-05-07 08:09:10;0",
                                                           "P;2;Lang;Lisa;1966-11-12", "E;2024-05-08 09:10:11;1"})
             Settings(run, "Communication/SerialPort", run.FilePath("ttyUSB0"))
-            Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ImportTests).Assembly.CodeBase).LocalPath)
-            Using socat = Process.Start("socat", "pty,raw,echo=0,link=" & run.FilePath("unit") & " pty,raw,echo=0,link=" & run.FilePath("ttyUSB0"))
-                Dim t0 = Date.Now
-                While Not File.Exists(run.FilePath("ttyUSB0")) AndAlso (Date.Now - t0).TotalSeconds < 10
-                    Threading.Thread.Sleep(50)
-                End While
-                Using unit = Process.Start("mono", Path.Combine(sBuild, "HandheldUnit.exe") & " " & run.FilePath("unit") & " " & run.FilePath("unit.txt") & " " & run.FilePath("transfer"))
-                    Try
-                        run.Start("ImportSerialUnit")
-                    Finally
-                        unit.Kill()
-                        socat.Kill()
-                    End Try
-                End Using
-            End Using
-            Assert.Equal("3", Sql(run, "SELECT COUNT(*) FROM tblExamination"))
+            RunWithSerialUnit(run, run.FilePath("ttyUSB0"), "ImportSerialUnit")
+            Assert.Equal("1955-04-03 Kurz 2024-05-06 07:08:09,1955-04-03 Kurz 2024-05-07 08:09:10,1966-11-12 Lang 2024-05-08 09:10:11",
+                         Sql(run, "SELECT GROUP_CONCAT(x) FROM (SELECT date(p.DateOfBirth) || ' ' || p.LastName || ' ' || e.DateOfExam AS x FROM tblExamination e JOIN tblPatient p ON e.InternalID = p.InternalID ORDER BY 1)"))
         End Using
     End Sub
 

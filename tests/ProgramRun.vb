@@ -5,6 +5,8 @@ Public Class ProgramRun
     Implements IDisposable
 
     Public ReadOnly Folder As String
+    ''' <summary>Environment variables of the program's runs (stand-ins' files, the modem-line preload).</summary>
+    Public ReadOnly Variables As New Dictionary(Of String, String)
 
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "pdmtest_" & Guid.NewGuid().ToString("N").Substring(0, 8))
@@ -39,6 +41,9 @@ Public Class ProgramRun
             .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardError = True}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("PDM_SCENARIO") = sScenario
+        For Each variable In Variables
+            info.EnvironmentVariables(variable.Key) = variable.Value
+        Next
         Using p As Process = Process.Start(info)
             Dim sError = p.StandardError.ReadToEndAsync()
             If Not p.WaitForExit(120000) Then

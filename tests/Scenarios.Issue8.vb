@@ -67,6 +67,19 @@ Partial Public Class Scenarios
                                              End Sub)
     End Sub
 
+    ''' <summary>Export dialog: all patients to the control unit on the serial port, once the unit's key is pressed.</summary>
+    Public Shared Sub ExportAllToSerialUnit(main As Form)
+        Dim m = CType(main, Program)
+        m.DataGridView_Patients.SelectAll()
+        Launcher.OnDialog = Sub(f)
+                                Dim d = CType(f, ExportDialog)
+                                File.WriteAllText("transfer", "receive")
+                                d.RadioButton_Unit.PerformClick()
+                                d.OK_Button.PerformClick()
+                            End Sub
+        m.btn_Export.PerformClick()
+    End Sub
+
     ''' <summary>
     ''' E-mail from the export dialog (MAPI format): it stops where the zip library refuses.
     ''' Behind that check, ExportToEmail sends the U12 it left in the temp folder by MAPI
