@@ -385,7 +385,7 @@ MoveExam_Exit:
                         DataGridView_Patients.Rows(I2).Selected = True
                         ' Keeps the column of the first displayed cell, so the grid scrolls to the
                         ' row without scrolling sideways.
-                        DataGridView_Patients.CurrentCell = DataGridView_Patients.Rows(I2).Cells(DataGridView_Patients.FirstDisplayedCell.ColumnIndex)
+                        DataGridView_Patients.CurrentCell = DataGridView_Patients.Rows(I2).Cells(DataGridView_Patients.FirstDisplayedScrollingColumnIndex)
                     End If
                 End If
                 Me.Cursor = Cursors.Arrow

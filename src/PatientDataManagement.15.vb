@@ -158,8 +158,8 @@ Partial Public Class PatientDataManagement
 
                                     ' UseFirst is flipped when the first ID is shorter, and the
                                     ' swap test below also compares lengths, so the two cancel
-                                    ' out. When the IDs differ in length, RadioButton1 keeps the
-                                    ' first record and RadioButton2 keeps the second.
+                                    ' out. RadioButton1 keeps the first record and RadioButton2
+                                    ' keeps the second, whatever the lengths of the IDs.
                                     UseFirst = True
                                     If Len(sExternalID1) < Len(sExternalID2) Then UseFirst = False
                                     If objDlgMultipleChanges.RadioButton2.Checked = True Then UseFirst = Not UseFirst
@@ -182,7 +182,7 @@ Partial Public Class PatientDataManagement
 
                                 ' Swaps so that strFile points at the record the user did not
                                 ' choose.
-                                If (UseFirst And Len(sExternalID1) > Len(sExternalID2)) Or (Not UseFirst And Len(sExternalID1) < Len(sExternalID2)) Then
+                                If (UseFirst And Len(sExternalID1) >= Len(sExternalID2)) Or (Not UseFirst And Len(sExternalID1) < Len(sExternalID2)) Then
                                     temp = strFile
                                     strFile = FName2
                                     FName2 = temp

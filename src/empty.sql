@@ -38,3 +38,9 @@ CREATE TABLE tblExamination (
 CREATE INDEX idxPatientFileName ON tblPatient (FileName);
 CREATE INDEX idxPatientLastName ON tblPatient (LastName);
 CREATE INDEX idxExaminationInternalID ON tblExamination (InternalID);
+
+-- Jet's relation tblPatient-tblExamination with cascading delete: a patient's examinations go with it.
+CREATE TRIGGER trgPatientDeleteExaminations AFTER DELETE ON tblPatient
+BEGIN
+    DELETE FROM tblExamination WHERE InternalID = OLD.InternalID;
+END;

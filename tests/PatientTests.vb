@@ -39,8 +39,12 @@ Public Class PatientTests
         Using run = Made()
             run.Start("RenameAndClear")
             Assert.Contains("| patient renamed | SUCCESS | from: Berg, Anna", run.AuditLog())
+            ' No examination rows are left without their patient (Berg's old InternalID).
+            Const sOrphans As String = "SELECT COUNT(*) FROM tblExamination WHERE InternalID NOT IN (SELECT InternalID FROM tblPatient)"
+            Assert.Equal("0", ImportData.Sql(run, sOrphans))
             run.Start("DeletePatient")
-            Assert.Contains("| patient deleted | SUCCESS | patient: Klein, Otto", run.AuditLog())
+            Assert.Contains("| patient deleted | SUCCESS | patient: Bergmann, Anna", run.AuditLog())
+            Assert.Equal("0", ImportData.Sql(run, sOrphans))
         End Using
     End Sub
 

@@ -123,10 +123,10 @@ Partial Public Class Scenarios
         Assert.Equal(0, m.DataGridView_Patients.SelectedRows.Count)
     End Sub
 
-    ''' <summary>Del in the list deletes nothing; Delete Patient with the Alert dialog deletes Klein.</summary>
+    ''' <summary>Del in the list deletes nothing; Delete Patient with the Alert dialog deletes Bergmann.</summary>
     Public Shared Sub DeletePatient(main As Form)
         Dim m = CType(main, Program)
-        Dim sFile As String = SelectPatient(m, "Klein")
+        Dim sFile As String = SelectPatient(m, "Bergmann")
         m.DataGridView_Patients.Focus()
         Raise(m.DataGridView_Patients, "OnKeyDown", New KeyEventArgs(Keys.Delete))
         Pump(200)
@@ -134,7 +134,7 @@ Partial Public Class Scenarios
         Launcher.OnDialog = Sub(f) CType(f, Global.PatientDataManagement.Alert).OK_Button.PerformClick()
         m.btn_DeletePatient.PerformClick()
         Pump(300)
-        Assert.Equal("Bergmann,Muster", Names(m.DataGridView_Patients))
+        Assert.Equal("Klein,Muster", Names(m.DataGridView_Patients))
         Assert.False(File.Exists(sFile))
     End Sub
 
@@ -156,6 +156,9 @@ Partial Public Class Scenarios
         Pump(300)
         Key(m.DataGridView_Patients, Keys.F5)
         Assert.Equal(3, m.DataGridView_Patients.Rows.Count)
+        ' A typed letter selects the first patient with that initial.
+        Key(m.DataGridView_Patients, Keys.K)
+        Assert.Equal("Klein", m.DataGridView_Patients.SelectedRows(0).Cells("LastName").Value)
     End Sub
 
     ''' <summary>Runs a search with the extended fields as they are and gives the patients found.</summary>

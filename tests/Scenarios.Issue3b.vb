@@ -220,6 +220,9 @@ Partial Public Class Scenarios
         ' Klein without an ID goes into Klein with one unasked.
         Assert.DoesNotContain("Klein", sOffered)
         Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
+        ' The chosen record (RadioButton1, checked) is kept, though both IDs have the same length.
+        Dim sKept = m.DataGridView_Patients.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("LastName").Value) = "Muster").Cells("ExternalID").Value
+        Assert.EndsWith(", " & sKept, sOffered.Split("|"c)(0))
         Launcher.OnDialog = Nothing
         Key(m.DataGridView_Patients, Keys.F10)
         Pump(1000)
