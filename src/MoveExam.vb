@@ -193,7 +193,7 @@ Public Class MoveExam
                 DataGridView_PatientList.Rows(iSelR).Selected = True
 
                 ' Erste Zeile ausgeben
-                DataGridView_PatientList.CurrentCell = DataGridView_PatientList.Rows(iSelR).Cells(DataGridView_PatientList.FirstDisplayedCell.ColumnIndex)
+                DataGridView_PatientList.CurrentCell = DataGridView_PatientList.Rows(iSelR).Cells(DataGridView_PatientList.FirstDisplayedScrollingColumnIndex)
             End If
         End If
 

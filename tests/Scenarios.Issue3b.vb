@@ -132,13 +132,11 @@ Partial Public Class Scenarios
         Assert.True(m.Label_Pi.Visible)
     End Sub
 
-    ''' <summary>Chooses this patient in the MoveExam dialog and OK.</summary>
+    ''' <summary>Chooses this patient in the MoveExam dialog by typing its initial, and OK.</summary>
     Private Shared Sub MoveTo(sLast As String)
         Launcher.OnDialog = Sub(f)
                                 Dim d = CType(f, Global.PatientDataManagement.MoveExam)
-                                Dim g = d.DataGridView_PatientList
-                                g.ClearSelection()
-                                g.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("LastName").Value) = sLast).Selected = True
+                                Raise(d.DataGridView_PatientList, "OnKeyUp", New KeyEventArgs(CType(Asc(sLast), Keys)))
                                 d.OK_Button.PerformClick()
                             End Sub
     End Sub
