@@ -706,7 +706,7 @@ Public Class Export
 
         ' Write list of files into U12 header
         subStrm = New FileStream(sU12file, FileMode.Create, FileAccess.Write)
-        writer = New StreamWriter(subStrm)
+        writer = New StreamWriter(subStrm) With {.NewLine = vbCrLf}
         writer.Write(Format(iAnzahlDateien, ""))
         writer.WriteLine()
 

@@ -183,6 +183,7 @@ Partial Public Class PatientDataManagement
         If Not Directory.Exists(Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath) Then
             Try
                 Directory.CreateDirectory(Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath)
+                Main.GLB_Settings.Convert2ShortPathName(Main.GLB_Settings.bool16bitCompatibility)
             Catch ex As Exception
                 ExceptionMessage(ex, "Create Directory failed>" & Main.GLB_Settings.OcuDB(Main.GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath & "<", True)
             End Try

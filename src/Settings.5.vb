@@ -138,7 +138,7 @@ Partial Public Class Settings
         Next i
     End Sub
 
-    Private Sub Convert2ShortPathName(bool16bitCompatibility As Boolean)
+    Friend Sub Convert2ShortPathName(bool16bitCompatibility As Boolean)
         Dim i As Integer
         ' Database slots run from 0 to MAX_DB_COUNT inclusive, while devices run from 1 to
         ' iDevicesCount.

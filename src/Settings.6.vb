@@ -128,6 +128,7 @@ Partial Public Class Settings
 
 
         WriteIniFile()
+        Convert2ShortPathName(bool16bitCompatibility)
 
         If (boolBackupEnabled) Then
             Dim sTopoPath As String

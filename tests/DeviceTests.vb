@@ -34,6 +34,7 @@ Public Class DeviceTests
             Assert.Contains("examination viewed", run.AuditLog())
             Assert.False(File.Exists(run.FilePath("dev/temp_pat.dat")))
             Assert.Equal("3", File.ReadAllLines(run.FilePath("dev/GO_CALL.NFO"))(1))
+            Assert.EndsWith(".BMP", File.ReadAllLines(run.FilePath("dev/args.txt"))(2))
         End Using
     End Sub
 
@@ -100,7 +101,7 @@ Public Class DeviceTests
             Dim sSlot As String = "x" & sExam.Replace("_", " ") & "   "
             Assert.Contains("Result[SYNC]=OK", DefaultPat(run, 0, "SYNC"))
             Assert.Contains("Result[EXPORT_U12]=OK, " & sExam, DefaultPat(run, 3, "EXPORT_U12=" & run.FilePath("out.U12"), sSlot))
-            Assert.True(File.Exists(run.FilePath("out.U12")))
+            Assert.StartsWith("1" & vbCrLf & "TOPO.DAT\", File.ReadAllText(run.FilePath("out.U12")))
             Assert.Contains("Result[DELETE_EXAMS]=OK; 1 EXAMS DELETED", DefaultPat(run, 3, "DELETE_EXAMS", sSlot))
             Assert.Contains("Result[DELETE_PAT]=OK", DefaultPat(run, 3, "DELETE_PAT"))
             Assert.Equal(0, Count(run, "tblPatient"))

@@ -70,8 +70,9 @@ Public Class ExportTests
 
     <Fact>
     Public Sub UnitExportCreatesThePatientOnTheUnitAndSendsItsExamination()
-        ' The bitmap as the import from the unit leaves it: names and birth date, the print
-        ' buffer (byte 7 = 1: sent), then the unit's seven blocks, its examination line at 16.
+        ' The bitmap laid out as the import from the unit writes it: names and birth date, the print
+        ' buffer, then the unit's seven blocks, its examination line at 16. The import leaves 0 in
+        ' print-buffer byte 7, the flag the export needs to send an examination; the test sets it to 1.
         Dim bitmap(64 + 256 + 7 * 256 - 1) As Byte
         bitmap(64 + 7) = 1
         Encoding.ASCII.GetBytes("E;2024-03-14 10:20:30;1;1").CopyTo(bitmap, 64 + 256 + 16)

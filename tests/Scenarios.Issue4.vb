@@ -40,12 +40,15 @@ Partial Public Class Scenarios
         If failure IsNot Nothing Then Throw New Exception("in the settings dialog", failure)
     End Sub
 
-    ''' <summary>Fills a value on every tab of the settings dialog and saves.</summary>
+    ''' <summary>Fills a value on every tab of the settings dialog and saves; the device set there
+    ''' (the stand-in) then adds an examination.</summary>
     Public Shared Sub SettingsSaveAllTabs(main As Form)
         For Each sDir In {"gdt", "hl7in", "hl7out", "auto", "backup"}
             Directory.CreateDirectory(Here(sDir))
         Next
-        InSettings(CType(main, Program),
+        Dim m = CType(main, Program)
+        TypePatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        InSettings(m,
             Sub(s)
                 s.CheckBox_AutoCase.Checked = False
                 s.TextBox_Comment1.Text = "Insurance"
@@ -85,6 +88,8 @@ Partial Public Class Scenarios
                 s.TextBox_Minetia_ExportFolder.Text = Here("minetia")
                 s.btn_Settings_Save.PerformClick()
             End Sub)
+        m.btn_Device1.PerformClick()
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
     End Sub
 
     ''' <summary>After a restart the dialog shows what SettingsSaveAllTabs saved; a change is then cancelled.</summary>

@@ -9,6 +9,8 @@ Public Class SettingsTests
         Using run As New ProgramRun
             Directory.CreateDirectory(run.FilePath("DCMTK"))
             File.WriteAllText(run.FilePath("DCMTK/findscu.exe"), "")
+            Directory.CreateDirectory(run.FilePath("dev3"))
+            File.Copy(Path.Combine(Path.GetDirectoryName(New Uri(GetType(SettingsTests).Assembly.CodeBase).LocalPath), "Device.exe"), run.FilePath("dev3/run.exe"))
             run.Start("SettingsSaveAllTabs")
             Dim sGoXml As String = File.ReadAllText(run.FilePath("go.xml"))
             Assert.Contains("<SMTPPwd>", sGoXml)

@@ -4,7 +4,8 @@
 ' with or without quotes, or, when they were too long, the same text in arglist.txt in its
 ' working folder. Like a device, it adds one new examination for its device number, dated now,
 ' to temp_pat.dat in the data folder (the first argument naming a folder that holds one), in the
-' record layout TempPat.GetExaminationInfo reads, and exits. Its device number is the argument
+' record layout TempPat.GetExaminationInfo reads, writes its arguments to args.txt there (one a
+' line), and exits. Its device number is the argument
 ' DEVICE=n (a device's CommandlineParameter in go.xml), else the first number on the second line
 ' of GO_CALL.NFO (the enabled devices).
 ' Exit code 0 when the examination was added, 1 when there was no temp_pat.dat.
@@ -24,6 +25,7 @@ Module Device
             FirstOrDefault(Function(a) File.Exists(Path.Combine(a, "temp_pat.dat")))
         If sData Is Nothing Then Return 1
         Dim sTempPat As String = Path.Combine(sData, "temp_pat.dat")
+        File.WriteAllLines(Path.Combine(sData, "args.txt"), args)
 
         Dim iDevice As Integer = 0
         Dim sNumber As String = args.FirstOrDefault(Function(a) a.StartsWith("DEVICE=", StringComparison.OrdinalIgnoreCase))
