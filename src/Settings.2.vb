@@ -27,8 +27,7 @@ Partial Public Class Settings
             Return
         End If
 
-        ' File names are not case sensitive on Windows, so this opens the same file as go.xml.
-        fs = New FileStream("GO.XML", FileMode.Open, FileAccess.Read)
+        fs = New FileStream("go.xml", FileMode.Open, FileAccess.Read)
         ' From this stream, create a BinaryReader.
         iFileLength = fs.Length
         If iFileLength = 0 Then

@@ -245,7 +245,7 @@ Partial Public Class Settings
                 End If
             End If
             If boolContinue Then
-                Reader = New XmlTextReader("GO.XML")
+                Reader = New XmlTextReader("go.xml")
                 ' With no resolver, the reader does not fetch external DTDs or entities referenced
                 ' by the file.
                 Reader.XmlResolver = Nothing
