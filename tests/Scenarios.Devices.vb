@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 
-''' <summary>Devices and the programs that call this one (issue 5).</summary>
+''' <summary>Devices and the programs that call this one.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>Lets the program work until the condition holds (at most 30 s).</summary>

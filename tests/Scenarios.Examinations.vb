@@ -4,7 +4,7 @@ Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 Imports Prog = PatientDataManagement.Main
 
-''' <summary>Examinations, databases and service functions (issue 3, second part).</summary>
+''' <summary>Examinations, databases and service functions.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>A right click on a column header and a click on the menu entry with this tag.</summary>

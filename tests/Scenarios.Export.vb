@@ -6,7 +6,7 @@ Imports ExportDialog = PatientDataManagement.Export
 Imports PdmMain = PatientDataManagement.Main
 Imports MailFormat = PatientDataManagement.Mail.Format
 
-''' <summary>Export and e-mail (issue 8). The patient Muster with one examination is there already.</summary>
+''' <summary>Export and e-mail. The patient Muster with one examination is there already.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>Selects the first patient and waits until its examination list is read from its file.</summary>

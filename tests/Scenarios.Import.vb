@@ -5,7 +5,7 @@ Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 Imports ImportDialog = PatientDataManagement.Import
 
-''' <summary>Import, bulk import, automatic import and backup (issue 6).</summary>
+''' <summary>Import, bulk import, automatic import and backup.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>

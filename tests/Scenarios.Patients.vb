@@ -5,7 +5,7 @@ Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 Imports Prog = PatientDataManagement.Main
 
-''' <summary>Patients and examinations (issue 3): what a user does with them in the main window.</summary>
+''' <summary>Patients and examinations: what a user does with them in the main window.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>Lets the program's timers and queued events run for a while.</summary>

@@ -6,7 +6,7 @@ Imports Program = PatientDataManagement.PatientDataManagement
 Imports SettingsForm = PatientDataManagement.Settings
 Imports Globals = PatientDataManagement.Main
 
-''' <summary>Settings dialog, languages, layout and exit (issue 4).</summary>
+''' <summary>Settings dialog, languages, layout and exit.</summary>
 Partial Public Class Scenarios
 
     Private Shared Function Here(sName As String) As String

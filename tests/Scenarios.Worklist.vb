@@ -3,7 +3,7 @@ Imports Xunit
 Imports Program = PatientDataManagement.PatientDataManagement
 Imports Worklist = PatientDataManagement.DCMTK_MWL
 
-''' <summary>Worklist (issue 7).</summary>
+''' <summary>Worklist.</summary>
 Partial Public Class Scenarios
 
     ''' <summary>MWL, Berger's entry taken from the listed entries, twice (the first time it
