@@ -9,8 +9,7 @@ Public Class DeviceTests
     Friend Shared Sub SetDevice(run As ProgramRun, Optional sMore As String = "")
         Dim sDev As String = run.FilePath("dev")
         Directory.CreateDirectory(sDev)
-        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(DeviceTests).Assembly.CodeBase).LocalPath)
-        File.Copy(Path.Combine(sBuild, "Device.exe"), Path.Combine(sDev, "Device.exe"))
+        File.Copy(Path.Combine(ProgramRun.BuildFolder, "Device.exe"), Path.Combine(sDev, "Device.exe"))
         PatientTests.WriteSettings(run, "<Device3><Enabled>True</Enabled><ProgramFile>" & sDev & "/Device.exe</ProgramFile><DataPath>" & sDev &
             "</DataPath><CommandlineParameter>DEVICE=3</CommandlineParameter></Device3>" & sMore)
     End Sub

@@ -5,8 +5,6 @@ Imports Xunit
 ''' <summary>J23 export dialog, e-mail, J24 Minetia export.</summary>
 Public Class ExportTests
 
-    Private Shared ReadOnly BuildFolder As String = Path.GetDirectoryName(New Uri(GetType(ExportTests).Assembly.CodeBase).LocalPath)
-
     ''' <summary>
     ''' Makes the patient Muster through the program and gives it one topography examination with
     ''' its bitmap, as a device program leaves them in the patient file and the bitmap folder.
@@ -107,9 +105,9 @@ Public Class ExportTests
     Public Sub MailFromTheExportAndCtrlClickStopAtTheLicenceAndSendByMapiAndSmtp()
         Using run As New ProgramRun
             MakePatientWithExam(run)
-            File.Copy(Path.Combine(BuildFolder, "ocu32ext.exe"), run.FilePath("ocu32ext.exe"))
+            File.Copy(Path.Combine(ProgramRun.BuildFolder, "ocu32ext.exe"), run.FilePath("ocu32ext.exe"))
             Dim server As Process = Process.Start(New ProcessStartInfo("mono", "SmtpServer.exe """ & run.FilePath("mails") & """ 90 pdm secret") With {
-                .WorkingDirectory = BuildFolder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True})
+                .WorkingDirectory = ProgramRun.BuildFolder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True})
             Assert.StartsWith("SmtpServer: listening", server.StandardOutput.ReadLine())
             Try
                 run.Start("ExportByMail")

@@ -38,15 +38,14 @@ Friend Module ImportData
     ''' started with the modem-line stand-in (stubs/PtyModemLines).
     ''' </summary>
     Sub RunWithSerialUnit(run As ProgramRun, sPort As String, sScenario As String)
-        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ImportData).Assembly.CodeBase).LocalPath)
+        run.Variables("LD_PRELOAD") = Path.Combine(ProgramRun.BuildFolder, "ptymodemlines.so")
         Using socat = Process.Start("socat", "pty,raw,echo=0,link=" & run.FilePath("unit") & " pty,raw,echo=0,link=" & sPort)
             Dim t0 = Date.Now
             While Not File.Exists(sPort) AndAlso (Date.Now - t0).TotalSeconds < 10
                 Threading.Thread.Sleep(50)
             End While
-            Using unit = Process.Start("mono", Path.Combine(sBuild, "HandheldUnit.exe") & " " & run.FilePath("unit") & " " & run.FilePath("unit.txt") & " " & run.FilePath("transfer"))
+            Using unit = Process.Start("mono", Path.Combine(ProgramRun.BuildFolder, "HandheldUnit.exe") & " " & run.FilePath("unit") & " " & run.FilePath("unit.txt") & " " & run.FilePath("transfer"))
                 Try
-                    run.Variables("LD_PRELOAD") = Path.Combine(sBuild, "ptymodemlines.so")
                     run.Start(sScenario)
                 Finally
                     unit.Kill()

@@ -4,6 +4,9 @@ Imports System.IO
 Public Class ProgramRun
     Implements IDisposable
 
+    ''' <summary>The tests' build folder: the program, the stand-ins and the test data.</summary>
+    Public Shared ReadOnly BuildFolder As String = Path.GetDirectoryName(New Uri(GetType(ProgramRun).Assembly.CodeBase).LocalPath)
+
     Public ReadOnly Folder As String
     ''' <summary>Environment variables of the program's runs (stand-ins' files, the modem-line preload).</summary>
     Public ReadOnly Variables As New Dictionary(Of String, String)
@@ -11,9 +14,8 @@ Public Class ProgramRun
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "pdmtest_" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Folder)
-        Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(ProgramRun).Assembly.CodeBase).LocalPath)
         For Each sFile In {"PatientDataManagement.exe", "PatientDataManagement.pdb", "empty.mdb", "PatientDataManagement.Tests.exe", "xunit.assert.dll"}
-            File.Copy(Path.Combine(sBuild, sFile), Path.Combine(Folder, sFile))
+            File.Copy(Path.Combine(BuildFolder, sFile), Path.Combine(Folder, sFile))
         Next
         ' Mono's WinForms can throw from a form's finalizer after the program has ended (GDI+
         ' InvalidParameter in a layout); the old policy keeps that from failing a finished run.

@@ -10,7 +10,7 @@ Public Class SettingsTests
             Directory.CreateDirectory(run.FilePath("DCMTK"))
             File.WriteAllText(run.FilePath("DCMTK/findscu.exe"), "")
             Directory.CreateDirectory(run.FilePath("dev3"))
-            File.Copy(Path.Combine(Path.GetDirectoryName(New Uri(GetType(SettingsTests).Assembly.CodeBase).LocalPath), "Device.exe"), run.FilePath("dev3/run.exe"))
+            File.Copy(Path.Combine(ProgramRun.BuildFolder, "Device.exe"), run.FilePath("dev3/run.exe"))
             run.Start("SettingsSaveAllTabs")
             Dim sGoXml As String = File.ReadAllText(run.FilePath("go.xml"))
             Assert.Contains("<SMTPPwd>", sGoXml)
@@ -63,8 +63,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub LanguageFileIsOfferedAndChangesTheWindowTexts()
         Using run As New ProgramRun
-            Dim sBuild As String = Path.GetDirectoryName(New Uri(GetType(SettingsTests).Assembly.CodeBase).LocalPath)
-            File.Copy(Path.Combine(sBuild, "go.net.l07"), run.FilePath("go.net.l07"))
+            File.Copy(Path.Combine(ProgramRun.BuildFolder, "go.net.l07"), run.FilePath("go.net.l07"))
             run.Start("SettingsChooseLanguage7")
             Check(run, "EndButtonSaysFino")
         End Using
