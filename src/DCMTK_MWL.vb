@@ -549,9 +549,9 @@ Public Class DCMTK_MWL
                 rDataRow("RequestedProcedureID") = sRequestedProcedureID
 
                 ' The birth date must have at least 8 digits, YYYYMMDD. Characters 1–4, 5–6 and
-                ' 7–8 become year, month and day; shorter or invalid dates throw here.
-                dDOB = New DateTime(CInt(Mid(sPatientsBirthDate, 1, 4)), CInt(Mid(sPatientsBirthDate, 5, 2)), CInt(Mid(sPatientsBirthDate, 7, 2)))
-                rDataRow("DateOfBirth") = dDOB
+                ' 7–8 become year, month and day; records with shorter or invalid dates are not listed.
+                Dim boolDOBValid As Boolean = DateTime.TryParseExact(Strings.Left(sPatientsBirthDate, 8), "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dDOB)
+                If boolDOBValid Then rDataRow("DateOfBirth") = dDOB
 
                 rDataRow("Sex") = sPatientsSex
 
@@ -570,11 +570,24 @@ Public Class DCMTK_MWL
 
                 rDataRow("CharSet") = sCharSet
 
-                objMWL.Rows.Add(rDataRow)
+                If boolDOBValid Then objMWL.Rows.Add(rDataRow)
 
                 ' Only these fields are reset between records. Accession number, requested
                 ' procedure ID, sex, modality, station AE title, start date, description and
                 ' character set carry over into the next record when it does not send them.
+                sSOPInstanceUID = ""
+                sPatientsName = ""
+                sPatientsFirstName = ""
+                sPatientsID = ""
+                sPatientsBirthDate = ""
+
+                sStudyInstanceUID = ""
+
+                sCommandLine = ""
+
+            ElseIf Strings.Left(ResultStringArray(iElementCounter), 11) = "W: --------" Or Strings.Left(ResultStringArray(iElementCounter), 11) = "I: --------" Then
+
+                ' A record that is not listed still ends at its separator line.
                 sSOPInstanceUID = ""
                 sPatientsName = ""
                 sPatientsFirstName = ""
@@ -624,10 +637,11 @@ Public Class DCMTK_MWL
 
             Dim processDCMTK_MWL As Process = Process.Start(startInfo)
 
-            ' Standard error is read before standard output, and both are joined in that order for
-            ' parsing.
-            sOutput = processDCMTK_MWL.StandardError.ReadToEnd
-            sOutput = sOutput & processDCMTK_MWL.StandardOutput.ReadToEnd
+            ' Standard error and standard output are read together, and both are joined in that
+            ' order for parsing.
+            Dim taskStdErr As System.Threading.Tasks.Task(Of String) = processDCMTK_MWL.StandardError.ReadToEndAsync()
+            sOutput = processDCMTK_MWL.StandardOutput.ReadToEnd
+            sOutput = taskStdErr.Result & sOutput
 
             processDCMTK_MWL.WaitForExit()
             processDCMTK_MWL.Close()
@@ -845,10 +859,12 @@ Public Class DCMTK_MWL
 
         ' Margins are scaled by DPI/100. At 96 DPI the grid is about 31 pixels narrower and 240
         ' pixels shorter than the form.
-        DataGridView_MWL.Width = Me.Width - 32 * Me.CreateGraphics.DpiX * 0.01
-        TextBox_Arguments.Width = DataGridView_MWL.Width
+        Using objGraphics As System.Drawing.Graphics = Me.CreateGraphics()
+            DataGridView_MWL.Width = Me.Width - 32 * objGraphics.DpiX * 0.01
+            TextBox_Arguments.Width = DataGridView_MWL.Width
 
-        DataGridView_MWL.Height = Me.Height - 250 * Me.CreateGraphics.DpiY * 0.01
+            DataGridView_MWL.Height = Me.Height - 250 * objGraphics.DpiY * 0.01
+        End Using
 
     End Sub
 
