@@ -242,6 +242,8 @@ Partial Public Class Import
                 End If
                 iLine += 1
             End While
+            srFile.Close()
+            fstm.Close()
         End If
     End Sub
 
@@ -471,9 +473,9 @@ Partial Public Class Import
                             bST30(j) = bName(j)
                         End If
                     Next
-                    ' The writer's default encoding is UTF-8, so the field is 30 bytes only when
-                    ' every character is ASCII.
-                    MyBinaryWriterBMP.Write(bST30, 0, 30)
+                    ' The field is encoded with the record's code page (437), one byte per
+                    ' character, so it is always 30 bytes.
+                    MyBinaryWriterBMP.Write(Encoding.GetEncoding(aPatientList(i).iCodePage).GetBytes(bST30, 0, 30))
 
                     bName = aPatientList(i).FirstName.ToCharArray()
                     For j = 0 To 29
@@ -483,7 +485,7 @@ Partial Public Class Import
                             bST30(j) = bName(j)
                         End If
                     Next
-                    MyBinaryWriterBMP.Write(bST30, 0, 30)
+                    MyBinaryWriterBMP.Write(Encoding.GetEncoding(aPatientList(i).iCodePage).GetBytes(bST30, 0, 30))
 
                     bTemp = CByte(aPatientList(i).DateOfBirth.Day)
                     MyBinaryWriterBMP.Write(bTemp)
@@ -502,7 +504,7 @@ Partial Public Class Import
                     Runtime.InteropServices.Marshal.WriteByte(MyUSBIO.pWriteBuffer, 1, Asc("P"))
                     Runtime.InteropServices.Marshal.WriteByte(MyUSBIO.pWriteBuffer, 2, 4)
                     'HighByte
-                    bTemp = CByte((iExamCounter - 1) / 256)
+                    bTemp = CByte((iExamCounter - 1) \ 256)
                     Runtime.InteropServices.Marshal.WriteByte(MyUSBIO.pWriteBuffer, 3, bTemp)
                     'LowByte
                     bTemp = CByte((iExamCounter - 1) Mod 256)
@@ -724,7 +726,7 @@ Partial Public Class Import
                         sTempName = Replace(sName, p, "")
                         sTempName = Strings.Left(sTempName, InStrRev(sTempName, "\"))
 
-                        If Len(sTempName) > 0 Then sTempName = Mid(sTempName, 2)
+                        If Strings.Left(sTempName, 1) = "\" Then sTempName = Mid(sTempName, 2)
                         If Len(sTempName) > 0 Then sTempName = Strings.Left(sTempName, Len(sTempName) - 1)
                         If Len(sTempName) > 50 Then sTempName = Strings.Right(sTempName, 50)
                         TextBox_Path.Text = TextBox_Path.Text & sName
