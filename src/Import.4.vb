@@ -465,9 +465,11 @@ Partial Public Class Import
                             aExamList(iArray) = RowsDGV_ExamList(idx2 - 1).Cells("Index").Value
                             iArray = iArray + 1
                         Next idx2
-                        Call MergePatFile(sBackupPath + "\" + aPatientList(iPatientPointer).FileName, GLB_sPatientFolder + "\" + sFilename, strShadowFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, aExamList, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
-                        iGoodPatientListCount = iGoodPatientListCount + 1
-                        sCopiedPatientList(iGoodPatientListCount) = sFilename
+                        If sFilename <> "" Then
+                            Call MergePatFile(sBackupPath + "\" + aPatientList(iPatientPointer).FileName, GLB_sPatientFolder + "\" + sFilename, strShadowFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, aExamList, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
+                            iGoodPatientListCount = iGoodPatientListCount + 1
+                            sCopiedPatientList(iGoodPatientListCount) = sFilename
+                        End If
                     End If
                 Else
                     ' New Patient, have to generate file and fill new Tablerow
