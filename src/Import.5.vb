@@ -377,9 +377,11 @@ Partial Public Class Import
             ' Fill opens and closes its connection itself. ExecuteNonQuery needs this connection
             ' to be open explicitly.
             conDatabaseSource.Open()
+            Try
 
             i = 0
             Dim bExamShortenError As Boolean = False
+            Dim sShortenErrorFile As String = ""
 
             For Each datRow In datTablePatient.Rows
                 sFileName = CStr(datRow("FileName"))
@@ -424,6 +426,7 @@ Partial Public Class Import
                                     ' "ABCDEFGHIJKLMNOP.BMP" (20 chars) becomes "IJKLMNOP.BMP".
                                     If eExamInfo.ExamInfo(i2).sBMPFile.Length > 12 Then
                                         bExamShortenError = True
+                                        sShortenErrorFile = sFileName
                                         eExamInfo.ExamInfo(i2).sBMPFile = Strings.Right(eExamInfo.ExamInfo(i2).sBMPFile, 12) ' HACK to pass the 12 character limit
                                     End If
                                     sCommandString += "?, "
@@ -452,13 +455,18 @@ Partial Public Class Import
                 Application.DoEvents()
             Next
 
-            ' The message appears once after the loop. At this point sFileName holds the file of
-            ' the last row visited.
+            ' The message appears once after the loop. It names the last file found with a long
+            ' bitmap file name.
             If bExamShortenError Then
                 bExamShortenError = False
-                MessageBox.Show("File " & sFileName & " is possibly defect. (Large bitmap-filename)")
+                MessageBox.Show("File " & sShortenErrorFile & " is possibly defect. (Large bitmap-filename)")
             End If
-            conDatabaseSource.Close()
+            Catch
+                Cursor = Cursors.Arrow
+                Throw
+            Finally
+                conDatabaseSource.Close()
+            End Try
 
         End If
         conDatabase.Close()
