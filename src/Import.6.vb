@@ -43,7 +43,10 @@ Partial Public Class Import
             End If
             Dim fileinfoU12 As New FileInfo(sU12File)
             lTotalFilesize = fileinfoU12.Length
-            If OutOfSpace(lFreeSpace, lTotalFilesize) Then Exit Function
+            If OutOfSpace(lFreeSpace, lTotalFilesize) Then
+                Me.Cursor = Cursors.Arrow
+                Exit Function
+            End If
             sExt = sU12File.Substring(sU12File.Length - 3).ToUpper
             If sAutoImportU12fileExt <> "" Then sExt = sAutoImportU12fileExt
             If sExt = "ZIP" Then
@@ -82,9 +85,16 @@ Partial Public Class Import
                 If driveinfoCD.IsReady Then
                     lFreeSpace = driveinfoCD.AvailableFreeSpace
                 End If
+                If sU12File = "" Then
+                    Me.Cursor = Cursors.Arrow
+                    Return False
+                End If
                 Dim fileinfoU12x As New FileInfo(sU12File)
                 lTotalFilesize = fileinfoU12x.Length
-                If OutOfSpace(lFreeSpace, lTotalFilesize) Then Exit Function
+                If OutOfSpace(lFreeSpace, lTotalFilesize) Then
+                    Me.Cursor = Cursors.Arrow
+                    Exit Function
+                End If
                 ToolStripStatusLabel_Import.Text = Language.T(3909, "Decompress U12-file")
                 System.Windows.Forms.Application.DoEvents()
                 If boolDeleteTempPath Then
@@ -109,6 +119,7 @@ Partial Public Class Import
                 End If
                 ToolStripProgressBar_Import.Value = 0
                 System.Windows.Forms.Application.DoEvents()
+                Try
                 FileStream = New FileStream(sU12File, FileMode.Open, FileAccess.Read)
                 StreamReader = New StreamReader(FileStream)
                 Dim iFileCount As Integer = Val(StreamReader.ReadLine)
@@ -131,6 +142,10 @@ Partial Public Class Import
                 'Nach dem 2. CR/LF Schluss
                 Do
                     arrBytes = BinaryReader.ReadBytes(1)
+                    If arrBytes.Length = 0 Then
+                        boolRetVal = False
+                        Exit Do
+                    End If
                     arrLastBytes(0) = arrLastBytes(1)
                     arrLastBytes(1) = arrBytes(0)
                     If arrLastBytes(0) = 13 And arrLastBytes(1) = 10 Then iCrLfCount = iCrLfCount - 1
@@ -166,6 +181,9 @@ Partial Public Class Import
                 Next
                 BinaryReader.Close()
                 FileStream.Close()
+                Finally
+                    If FileStream IsNot Nothing Then FileStream.Close()
+                End Try
                 ToolStripStatusLabel_Import.Text = ""
                 ToolStripStatusLabel_Counter.Text = ""
                 ToolStripProgressBar_Import.Value = 0
@@ -356,6 +374,7 @@ Partial Public Class Import
         ToolStripStatusLabel_Import.Text = Language.T(3930, "Waiting for connection")
         System.Windows.Forms.Application.DoEvents()
         SerialPort_Import.Open()
+        Try
         'wait for sync character
         If HHU_SyncPCTrans(bDeviceID, bLastByte) = False Then
             Select Case bLastByte
@@ -410,7 +429,9 @@ Partial Public Class Import
         ToolStripStatusLabel_Import.Text = ""
         ToolStripProgressBar_Import.Value = 0
         System.Windows.Forms.Application.DoEvents()
-        SerialPort_Import.Close()
+        Finally
+            SerialPort_Import.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' send sync charactew
