@@ -523,13 +523,14 @@ Partial Public Class Import
             Marshal.WriteByte(MyUSBIO.pWriteBuffer, 4, bLow)
             MyUSBIO.Write(5)
             MyUSBIO.Read(64, result)
-            ' The count is read without checking result, unlike USB_GetExamCount. The first byte
-            ' is the high byte.
+            ' The count is kept only when the read returns 64 bytes, as in USB_GetExamCount, and
+            ' is 0 otherwise. The first byte is the high byte.
             bErrLo = Marshal.ReadByte(MyUSBIO.pReadBuffer, 0)
             iCount = bErrLo * 256
             bErrLo = Marshal.ReadByte(MyUSBIO.pReadBuffer, 1)
 
             iCount = iCount Or bErrLo
+            If result <> &H40 Then iCount = 0
             'test für PSS
             If cUSBDeviceID = 24 Then
                 iCount = 0
