@@ -177,7 +177,7 @@ Public Class MoveExam
             For iRow = 0 To DataGridView_PatientList.Rows.Count - 1
                 ' Both sides are uppercase, so "m" and "M" match alike. An empty last name never
                 ' matches.
-                sL = Mid(DataGridView_PatientList.Rows(iRow).Cells("LastName").Value, 1, 1).ToUpper
+                sL = Mid(Convert.ToString(DataGridView_PatientList.Rows(iRow).Cells("LastName").Value), 1, 1).ToUpper
                 If sL = sT Then
                     bFound = True
                     iSelR = iRow
