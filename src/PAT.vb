@@ -136,6 +136,7 @@ Public Class CmdLine
             'The first sign in the string is NOT a "
             '=> search for the first " " (space)
             i = InStr(2, sHelp, " ", CompareMethod.Binary)
+            If i = 0 Then i = Len(sHelp)
             i += 1
         End If
         sHelp = Mid(sHelp, i)
