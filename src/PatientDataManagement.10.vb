@@ -108,7 +108,7 @@ Partial Public Class PatientDataManagement
                                     ' slot points at the old device, nothing changes and only
                                     ' the mismatch message is shown.
                                     For i = 1 To 9
-                                        If GLB_Settings.aDeviceRanking(i) = iDevice Then
+                                        If GLB_Settings.aDeviceRanking(i) = iIntDevice Then
                                             GLB_Settings.aDeviceRanking(i) = CByte(iNewDevice2)
                                             GLB_Settings.Devices.aDevices(iNewDevice2).sProgramFile = GLB_Settings.Devices.aDevices(iDevice).sProgramFile
                                             GLB_Settings.Devices.aDevices(iNewDevice2).sProgramFileShort = GLB_Settings.Devices.aDevices(iDevice).sProgramFileShort
@@ -134,7 +134,7 @@ Partial Public Class PatientDataManagement
                             MessageBox.Show(sMSG, Language.T(1904, "Device type changed"), MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
                             sMSG = Language.T(1905, "Device type does not fit the installed software at") + " """ + GLB_Settings.Devices.aDevices(iIntDevice).sProgramPath + """"
-                            If GLB_DefaultPat.Enabled Then
+                            If GLB_DefaultPat.Enabled AndAlso iNewDevice2 <> -1 Then
                                 sMSG += vbNewLine & vbNewLine
                                 sMSG += Language.T(1907, "Current setting") + ": """ + GLB_Settings.Devices.aDevices(iIntDevice).sName + """ (ID: " & GLB_Settings.Devices.aDevices(iIntDevice).iNumber & ")" + vbNewLine
                                 sMSG += Language.T(1908, "Installed software requires") + ": """ + GLB_Settings.Devices.aDevices(iNewDevice2).sName + """ (ID: " & GLB_Settings.Devices.aDevices(iNewDevice2).iNumber & ")"
