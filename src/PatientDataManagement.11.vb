@@ -233,6 +233,7 @@ Partial Public Class PatientDataManagement
 
             Cursor = Cursors.Arrow
         End If
+        Cursor = Cursors.Arrow
 
         ' The device flag is cleared and the fast refresh restarted only after the returned data
         ' has been handled.
@@ -365,11 +366,12 @@ Partial Public Class PatientDataManagement
         ' removing patient.dat is important step
         Try
             ' The database row is removed only when this delete succeeded. The exception is kept
-            ' in x and not reported.
+            ' in x and reported.
             File.Delete(sPatFile)
             bDeviceFinishedOK = True
         Catch ex As Exception
             x = ex
+            ExceptionMessage(ex, "Deleting failed: " & sPatFile, True)
             bDeviceFinishedOK = False
         End Try
 
