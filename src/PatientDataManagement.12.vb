@@ -591,6 +591,7 @@ Partial Public Class PatientDataManagement
         sSQL = "SELECT * FROM tblExamination"
         MyConnection = New OleDbConnection(sDatabase)
         MyConnection.Open()
+        Try
 
         sSQL = "DELETE FROM tblExamination WHERE InternalID = ?"
         MyExamCommand = New OleDbCommand(sSQL, MyConnection)
@@ -620,7 +621,9 @@ Partial Public Class PatientDataManagement
                 MyExamCommand.ExecuteNonQuery()
             End If
         Next
+        Finally
         MyConnection.Close()
+        End Try
     End Sub
 
     ''' <summary>
