@@ -169,7 +169,7 @@ Partial Public Class PatientDataManagement
             Else
                 'Daten von Datenbank auslesen
                 Dim selectedRowColl As DataGridViewSelectedRowCollection = DataGridView_Patients.SelectedRows
-                ' This database path has no Try block and writes no audit entry.
+                ' This database path writes no audit entry.
                 Application.DoEvents()
 
                 If selectedRowColl.Count = 1 Then
@@ -181,13 +181,23 @@ Partial Public Class PatientDataManagement
                         If GLB_boolSearchMode = False Then
 
                             FileName = row.Cells("Sex").Value
-                            ComboBox_Sex.SelectedIndex = Val(FileName.ToString)
+                            Dim sex As Integer = Val(FileName.ToString)
+                            If sex < ComboBox_Sex.Items.Count Then
+                                ComboBox_Sex.SelectedIndex = sex
+                            Else
+                                ComboBox_Sex.SelectedIndex = 0
+                            End If
 
                             FileName = row.Cells("FirstName").Value
                             ed_FirstName.Text = FileName.ToString()
                             FileName = row.Cells("LastName").Value
                             ed_LastName.Text = FileName.ToString()
-                            DateTimePicker_DOB.Value = selectedRowColl.Item(0).Cells("DateOfBirth").Value
+                            Dim sdtDOB As Date = selectedRowColl.Item(0).Cells("DateOfBirth").Value
+                            If sdtDOB < DateTimePicker_DOB.MinDate Then
+                                Dim NullDate As Date
+                                sdtDOB = NullDate.AddDays(sdtDOB.Day - 1).AddMonths(sdtDOB.Month - 1).AddYears((sdtDOB.Year Mod 100) + 1899)
+                            End If
+                            DateTimePicker_DOB.Value = sdtDOB
                             TextBox_DOB.Text = DateTimePicker_DOB.Value.ToShortDateString
                             FileName = row.Cells("ExternalID").Value
                             ed_ID.Text = FileName.ToString()
@@ -223,7 +233,13 @@ Partial Public Class PatientDataManagement
 
                         ' Fill opens the connection itself when it is closed, and closes it again
                         ' afterwards.
-                        dataAdapter.Fill(myDs, "tblExamination")
+                        Try
+                            dataAdapter.Fill(myDs, "tblExamination")
+                        Catch ex As Exception
+                            ExceptionMessage(ex, "UpdateExaminationView failed.", False)
+                            boolUpdateRunning = False
+                            Exit Sub
+                        End Try
 
                         Dim table As DataTable = myDs.Tables("tblExamination")
 
