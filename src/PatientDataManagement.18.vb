@@ -417,7 +417,11 @@ Partial Public Class PatientDataManagement
                 sSQL &= "FROM tblPatient LEFT OUTER JOIN tblExamination ON (tblPatient.InternalID = tblExamination.InternalID)" & vbNewLine
                 sSQL2 &= "FROM tblExamination LEFT OUTER JOIN tblPatient ON (tblPatient.InternalID = tblExamination.InternalID)" & vbNewLine
             Else
-                sSQL = "SELECT * FROM tblPatient" & vbNewLine
+                If CheckBox_InvertResult.Checked = True Then
+                    sSQL = "SELECT tblPatient.InternalID FROM tblPatient" & vbNewLine
+                Else
+                    sSQL = "SELECT * FROM tblPatient" & vbNewLine
+                End If
                 sSQL2 = "SELECT DISTINCT tblPatient.InternalID, tblPatient.LastName, tblPatient.FirstName, tblPatient.DateOfBirth, tblPatient.ExternalID, tblPatient.Sex, tblPatient.Comment1, tblPatient.Comment2, tblPatient.Comment3, tblPatient.Comment4, tblPatient.Comment5, tblPatient.FileName, " &
                         "tblExamination.ExamIndex, tblExamination.ExamID, tblExamination.DateOfExam, tblExamination.DeviceNumber, tblExamination.Eye, tblExamination.ExamTyp, tblExamination.Comment, tblExamination.Result, tblExamination.Correction, tblExamination.BitmapFile" & vbNewLine &
                         "FROM tblExamination LEFT OUTER JOIN tblPatient ON (tblPatient.InternalID = tblExamination.InternalID)" & vbNewLine
@@ -678,7 +682,7 @@ Partial Public Class PatientDataManagement
         Dim bToken As Byte
         Dim objEncoding As Encoding = Encoding.GetEncoding(1252)     ' Codepage für Deutschländer
 
-        Dim objFile As FileStream
+        Dim objFile As FileStream = Nothing
         Dim aktuellerSatz As GDTsatz = New GDTsatz
         Dim sLine As String
         Dim strReader As StreamReader
@@ -778,6 +782,7 @@ Partial Public Class PatientDataManagement
                     objFile.Close()
                     boolSuccess = True
                 Catch ex As Exception
+                    If objFile IsNot Nothing Then objFile.Close()
                     ExceptionMessage(ex, "DICOM_ReadFile failed: >" & sLineTmp & "<", False)
                     boolSuccess = False
                 End Try
