@@ -16,9 +16,11 @@ Partial Public Class PatientDataManagement
 
         HL7_ReadFile = False
         Dim line As String = ""
+        Dim readStream As FileStream = Nothing
         If File.Exists(sFile) Then
             Try
                 Dim fstream As New FileStream(sFile, FileMode.Open, FileAccess.Read)
+                readStream = fstream
                 Dim strm As New StreamReader(fstream, defaultEnc)
 
                 Dim name As String
@@ -53,9 +55,9 @@ Partial Public Class PatientDataManagement
                                 'Find patient info 
                                 Do
                                     ' Segments are skipped until PID. HL7_GetEntry runs on each
-                                    ' line before the end-of-file check.
+                                    ' line that was read before end of file.
                                     line = strm.ReadLine
-                                    sPart = HL7_GetEntry(line)
+                                    If line IsNot Nothing Then sPart = HL7_GetEntry(line)
                                     If sPart = "PID" Then
                                         found = True
                                     End If
@@ -73,9 +75,10 @@ Partial Public Class PatientDataManagement
                                     ' PID-5 is read as Family^Given^Middle. The text before the
                                     ' first "^" becomes sNachname. Given and, if non-empty, middle
                                     ' are joined with a space into sVorname. Anything after the
-                                    ' third component is dropped. A name without any "^" makes Mid
-                                    ' get length -1 and throws.
+                                    ' third component is dropped. A name without any "^" is taken
+                                    ' as the family name alone.
                                     nP2 = InStr(sPart, "^")             'Name
+                                    If nP2 = 0 Then nP2 = Len(sPart) + 1
                                     HL7Patient.sNachname = Mid(sPart, 1, nP2 - 1)
                                     sPart = Mid(sPart, nP2 + 1)
                                     nP2 = InStr(sPart, "^")
@@ -150,7 +153,7 @@ Partial Public Class PatientDataManagement
                             'Find patient info 
                             Do
                                 line = strm.ReadLine
-                                sPart = HL7_GetEntry(line)
+                                If line IsNot Nothing Then sPart = HL7_GetEntry(line)
                                 If sPart = "PID" Then
                                     found = True
                                 End If
@@ -165,6 +168,7 @@ Partial Public Class PatientDataManagement
                                 Next
                                 '   PID-5 	Patient_Name
                                 nP2 = InStr(sPart, "^")             'Name
+                                If nP2 = 0 Then nP2 = Len(sPart) + 1
                                 HL7Patient.sNachname = Mid(sPart, 1, nP2 - 1)
                                 sPart = Mid(sPart, nP2 + 1)
                                 nP2 = InStr(sPart, "^")
@@ -230,6 +234,7 @@ Partial Public Class PatientDataManagement
             Catch ex As Exception
                 ExceptionMessage(ex, "HL7_ReadFile failed: >" & line & "<", False)
                 HL7_ReadFile = False
+                If readStream IsNot Nothing Then readStream.Close()
             End Try
             If HL7_ReadFile Then
                 ProcessGDT(HL7Patient)
@@ -524,6 +529,15 @@ Partial Public Class PatientDataManagement
                     daPatient.Fill(workdataset, "tblPatient")
 
                     workTable = workdataset.Tables("tblPatient")
+
+                    'Re-Create the Hashfile
+
+                    TempPat.GeneratePatientFile(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\" + setHash, GDT.bGeschlecht, GDT.sNachname, GDT.sVorname, GDT.sPatID, GDT.sComment1, GDT.sComment2, GDT.sComment3, GDT.sComment4, GDT.sComment5, GDT.dDOB, nVisusParam, nCodePages)
+
+                    ' The new patient file is written first and the backed-up old file is then
+                    ' merged into it, both before the database row is saved.
+                    TempPat.MergePatFile(GDTBackupFolder() + "\" + BackupFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\" + setHash, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, TempPat.MergePatAuditLogMode.NoLog)
+
                     ' The old row is deleted and committed through its own connection. The
                     ' replacement row is inserted later through GLB_objConn, at the final Update.
                     workTable.Rows(0).Delete()
@@ -555,15 +569,6 @@ Partial Public Class PatientDataManagement
                     row("Sex") = GDT.bGeschlecht
 
                     workTable.Rows.Add(row)
-
-
-                    'Re-Create the Hashfile
-
-                    TempPat.GeneratePatientFile(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\" + setHash, GDT.bGeschlecht, GDT.sNachname, GDT.sVorname, GDT.sPatID, GDT.sComment1, GDT.sComment2, GDT.sComment3, GDT.sComment4, GDT.sComment5, GDT.dDOB, nVisusParam, nCodePages)
-
-                    ' The new patient file is written first and the backed-up old file is then
-                    ' merged into it, both before the database row is saved.
-                    TempPat.MergePatFile(GDTBackupFolder() + "\" + BackupFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\" + setHash, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, TempPat.MergePatAuditLogMode.NoLog)
 
                     daPatient.Update(workdataset, "tblPatient")
 
