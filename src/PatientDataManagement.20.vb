@@ -389,10 +389,22 @@ Partial Public Class PatientDataManagement
 
         If boolFound Then
             If sFilename = "" Then
-                ' An existing row without a file name gets a hash name. The return value is
-                ' ignored, so the row counts as found either way.
+                ' An existing row without a file name gets a hash name, which is stored in the
+                ' row; the file is created when missing, and the row counts as found either way.
                 LogInfoMessage("AddGDTPatient: Get an empty filename for existing patient. Creating new filename. >" & GDT.sNachname & "," & GDT.sVorname & "<")
-                TempPat.GetHashFileName(sFilename, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\", GDT.sNachname, GDT.sVorname, GDT.dDOB, GDT.sPatID)
+                If Not TempPat.GetHashFileName(sFilename, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\", GDT.sNachname, GDT.sVorname, GDT.dDOB, GDT.sPatID) Then
+                    TempPat.GeneratePatientFile(GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainDataPath + "\" + sFilename, GDT.bGeschlecht, GDT.sNachname, GDT.sVorname, GDT.sPatID, GDT.sComment1, GDT.sComment2, GDT.sComment3, GDT.sComment4, GDT.sComment5, GDT.dDOB, iCurrentCommandCount, iCodePage)
+                End If
+                Dim dataset_FileName As New DataSet()
+                adapter_Patient = New OleDbDataAdapter("SELECT * FROM tblPatient WHERE InternalID = ?", GLB_objConn)
+                adapter_Patient.SelectCommand.Parameters.AddWithValue("InternalID", DataGridView_Patients.Rows(If(GLB_Settings.boolGDTselectByID, i, k)).Cells("InternalID").Value)
+                cb_Patient = New OleDbCommandBuilder(adapter_Patient)
+                adapter_Patient.Fill(dataset_FileName, "tblPatient")
+                dataset_FileName.Tables("tblPatient").Rows(0).Item("FileName") = sFilename
+                adapter_Patient.Update(dataset_FileName, "tblPatient")
+                dataset_FileName.Dispose()
+                adapter_Patient.Dispose()
+                ResetDataBinding(sFilename)
             End If
         Else
             ' For a new patient the return value decides: when GetHashFileName reports found, no
@@ -473,11 +485,11 @@ Partial Public Class PatientDataManagement
                     For k = 1 To ExaminationInfos.iExamCount
                         If Not ExaminationInfos.ExamInfo(k).boolIsDeleted Then
                             If ExaminationInfos.ExamInfo(k).dExamDate = GDT.dateExamPointer Then
-                                ' j is the zero-based position of the last non-deleted examination
+                                ' j is the position, from 1, of the last non-deleted examination
                                 ' dated dateExamPointer, counted over all entries including
-                                ' deleted ones. A match on the first examination also gives 0, so
-                                ' it starts the device the same way as no match.
-                                j = k - 1
+                                ' deleted ones, as StartDevice counts them. Without a match j
+                                ' stays 0 and the device starts without an examination.
+                                j = k
                             End If
                         End If
                     Next k
