@@ -19,9 +19,6 @@ Partial Public Class PatientDataManagement
         My.Application.Log.DefaultFileLogWriter.BaseFileName = (Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "GO"))
         My.Application.Log.DefaultFileLogWriter.AutoFlush = True
 
-        Dim sVersionInfo As String = Devices.OEM_VENDORNAME & "  -  Patient Data Management Version " & sVersion
-        LogInfoMessage("############################# " & sVersionInfo & " #############################")
-
         ' The vendor is chosen from a substring of the assembly name. LORLELIN is tested before
         ' PELLAVEL, and anything else falls back to OCULUS.
         If Reflection.Assembly.GetExecutingAssembly().FullName.Contains("GO_LORLELIN") = True Then
@@ -33,6 +30,9 @@ Partial Public Class PatientDataManagement
                 Devices.OEM_VENDORNAME = "OCULUS"
             End If
         End If
+
+        Dim sVersionInfo As String = Devices.OEM_VENDORNAME & "  -  Patient Data Management Version " & sVersion
+        LogInfoMessage("############################# " & sVersionInfo & " #############################")
 
         If Devices.OEM_VENDORNAME = "LORLELIN" Then
             GLB_boolLUSettings = False
@@ -108,7 +108,7 @@ Partial Public Class PatientDataManagement
         Application.DoEvents()
 
         If Environment.OSVersion.Platform <> PlatformID.Win32Windows Then
-            FileSystemWatcher_HL7.Path = Main.GLB_Settings.sHL7inputPath
+            If Directory.Exists(Main.GLB_Settings.sHL7inputPath) Then FileSystemWatcher_HL7.Path = Main.GLB_Settings.sHL7inputPath
             FileSystemWatcher_HL7.Filter = "*.*"
             ' A missing input folder switches the feature off for this session instead of failing
             ' when the path is watched.
@@ -119,7 +119,7 @@ Partial Public Class PatientDataManagement
                 FileSystemWatcher_HL7.EnableRaisingEvents = False
             End If
 
-            FileSystemWatcher_GDT.Path = Main.GLB_Settings.sGDTinputPath
+            If Directory.Exists(Main.GLB_Settings.sGDTinputPath) Then FileSystemWatcher_GDT.Path = Main.GLB_Settings.sGDTinputPath
             If Not Directory.Exists(Main.GLB_Settings.sGDTinputPath) Then Main.GLB_Settings.boolGDTenabled = False
             FileSystemWatcher_GDT.Filter = Main.GLB_Settings.sGDTinputFilter
             If Main.GLB_Settings.boolGDTenabled Then FileSystemWatcher_GDT.EnableRaisingEvents = True Else FileSystemWatcher_GDT.EnableRaisingEvents = False
