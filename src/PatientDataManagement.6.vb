@@ -100,14 +100,14 @@ Partial Public Class PatientDataManagement
                         ' Each requested exam takes a fixed 23-character slot: day at 2-3, month
                         ' at 5-6, year at 8-11, hour at 13-14, minute at 16-17, second at 19-20.
                         ' Characters 1 and 21-23 are not read. The date is built up from
-                        ' 0001-01-01, so "x05.03.2021 14:30:00" adds 4 days, 2 months and 2020
-                        ' years, giving 2021-03-05 14:30:00.
-                        iTime = Val(Mid$(oTemp, 2, 2))
-                        If iTime > 1 Then dDateTime = dDateTime.AddDays(iTime - 1)
-                        iTime = Val(Mid$(oTemp, 5, 2))
-                        If iTime > 1 Then dDateTime = dDateTime.AddMonths(iTime - 1)
+                        ' 0001-01-01, so "x05.03.2021 14:30:00" adds 2020 years, 2 months and 4
+                        ' days, giving 2021-03-05 14:30:00.
                         iTime = Val(Mid$(oTemp, 8, 4))
                         If iTime > 1 Then dDateTime = dDateTime.AddYears(iTime - 1)
+                        iTime = Val(Mid$(oTemp, 5, 2))
+                        If iTime > 1 Then dDateTime = dDateTime.AddMonths(iTime - 1)
+                        iTime = Val(Mid$(oTemp, 2, 2))
+                        If iTime > 1 Then dDateTime = dDateTime.AddDays(iTime - 1)
                         iTime = Val(Mid$(oTemp, 13, 2))
                         If iTime > 0 Then dDateTime = dDateTime.AddHours(iTime)
                         iTime = Val(Mid$(oTemp, 16, 2))
@@ -316,14 +316,14 @@ Partial Public Class PatientDataManagement
                         ReDim Preserve aDefPatExamInfo(iCharPos)
                         aDefPatExamInfo(iCharPos).bDevice = GLB_DefaultPat.bDevice
                         dDateTime = Nothing
-                        ' Same 23-character slot layout as DELETE_EXAMS. Day, month and year are
+                        ' Same 23-character slot layout as DELETE_EXAMS. Year, month and day are
                         ' added as offsets from 0001-01-01, then hour, minute and second.
-                        iWaitTime = Val(Mid$(sTmp, 2, 2))
-                        If iWaitTime > 1 Then dDateTime = dDateTime.AddDays(iWaitTime - 1)
-                        iWaitTime = Val(Mid$(sTmp, 5, 2))
-                        If iWaitTime > 1 Then dDateTime = dDateTime.AddMonths(iWaitTime - 1)
                         iWaitTime = Val(Mid$(sTmp, 8, 4))
                         If iWaitTime > 1 Then dDateTime = dDateTime.AddYears(iWaitTime - 1)
+                        iWaitTime = Val(Mid$(sTmp, 5, 2))
+                        If iWaitTime > 1 Then dDateTime = dDateTime.AddMonths(iWaitTime - 1)
+                        iWaitTime = Val(Mid$(sTmp, 2, 2))
+                        If iWaitTime > 1 Then dDateTime = dDateTime.AddDays(iWaitTime - 1)
                         iWaitTime = Val(Mid$(sTmp, 13, 2))
                         If iWaitTime > 0 Then dDateTime = dDateTime.AddHours(iWaitTime)
                         iWaitTime = Val(Mid$(sTmp, 16, 2))
