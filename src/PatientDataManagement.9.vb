@@ -62,6 +62,7 @@ Partial Public Class PatientDataManagement
                 ed_LastName.Focus()
             End If
         End If
+        If Not (i = 1 AndAlso iResult = DialogResult.Yes) Then EnableFileSystemWatcherDB()
     End Sub
 
     Private Sub btn_NewPatient_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_NewPatient.Click
@@ -242,7 +243,7 @@ Partial Public Class PatientDataManagement
         For i = 1 To LngLen
             ch = Mid(sInputTxt, i, 1)  ' Every char to check
             Select Case ch
-                Case 0, 1, 2, 3, 4, 5, 6, 7, 8, 9
+                Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
                     Output = Output + ch
             End Select
         Next
