@@ -53,7 +53,7 @@ Partial Public Class PatientDataManagement
     ''' without waiting for the target window to process it.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="PostMessage", CharSet:=CharSet.Auto, SetLastError:=True)>
-    Private Shared Function PostMessage(ByVal hWnd As Integer, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As Long) As Integer
+    Private Shared Function PostMessage(ByVal hWnd As Integer, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As IntPtr) As Integer
     End Function
 
     Friend WithEvents Timer_CorvisAutoImport As System.Windows.Forms.Timer
