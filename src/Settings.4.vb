@@ -249,6 +249,7 @@ Partial Public Class Settings
                 ' With no resolver, the reader does not fetch external DTDs or entities referenced
                 ' by the file.
                 Reader.XmlResolver = Nothing
+                Try
                 With Reader
                     Do While (.Read())
                         Select Case .NodeType
@@ -555,6 +556,9 @@ Partial Public Class Settings
                     Loop
                     .Close()
                 End With
+                Finally
+                    Reader.Close()
+                End Try
 
                 ' enforce path without backslash
                 If sBackupPath.EndsWith("\") Then sBackupPath = sBackupPath.Remove(sBackupPath.Length - 1)
@@ -598,6 +602,7 @@ Partial Public Class Settings
             fstr_old = New System.IO.FileStream(PatientDataManagement.sExePath & "\" & "GO.CFG", FileMode.Open, FileAccess.Read)
             infoReader = New System.IO.StreamReader(fstr_old)
             br_old = New System.IO.BinaryReader(fstr_old)
+            Try
 
             ' Read GO.CFG
             sRead = GO2x_LineInput(br_old, fgo_cfglength)
@@ -757,6 +762,9 @@ Partial Public Class Settings
                     File.Delete(PatientDataManagement.sExePath & "\" & "GO.INI")
                 End If ' GO.INI existiert
             End If ' Erste Zeile des Files war die richtige Versionsvermerk 
+            Finally
+                fstr_old.Close()
+            End Try
         End If  ' GO.CFG vorhanden
 
         ' check, if Windows 98
