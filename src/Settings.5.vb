@@ -49,6 +49,7 @@ Partial Public Class Settings
 
             Dim aXmlDocument As New XmlTextReader("go_import.xml")
             With aXmlDocument
+                Try
                 Do While .Read
                     Select Case .NodeType
                         Case XmlNodeType.Element
@@ -110,7 +111,9 @@ Partial Public Class Settings
 
                     End Select
                 Loop
+                Finally
                 .Close()
+                End Try
             End With
 
         End If
