@@ -105,7 +105,7 @@ Partial Public Class TempPat
                     If bCurrentPageNumber = 0 Then bComplete = True '...now this is an error...
                     ' A record whose follow-on pages reach past the end of the file stops parsing.
                     ' Records before it are kept.
-                    If (lCurrentPos + lAvailableBytesForDataRead) > length Then
+                    If (lCurrentPos + &H100 + lAvailableBytesForDataRead) > length Then
                         bComplete = True
                     End If
 
@@ -125,6 +125,9 @@ Partial Public Class TempPat
 
                         'Ermittle den eigentlichen Untersuchungstyp...
                         sInfoText = ""
+                        bHasAdditionalData = False
+                        bIsInStructuredData = False
+                        bIsSTL = False
                         If DeviceHasBitmaps(bDevice) Then
                             sBMPFile = ""
 
@@ -723,7 +726,7 @@ Partial Public Class TempPat
                                                         piOld = ba(iPos)
                                                 End Select
                                             Next
-                                            ReDim sInfotextBytes(ii)
+                                            ReDim sInfotextBytes(ii - 1)
                                             ii = 0
                                             piOld = 32
                                             For iPos = &H0 To &H7F
@@ -841,7 +844,8 @@ Partial Public Class TempPat
                                     For iPos = 42 To 44
                                         If ba(iPos) <> 0 Then sResult &= Chr(ba(iPos))
                                     Next
-                                    Info.ExamInfo(Info.iExamCount).sResult = "GFS: " & sResult
+                                    sResult = "GFS: " & sResult
+                                    Info.ExamInfo(Info.iExamCount).sResult = sResult
 
                                     sInfoText = ""
                                     For iPos = 45 To 55
