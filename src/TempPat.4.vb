@@ -520,7 +520,7 @@ Partial Public Class TempPat
                   ' The raw sum is made of bits 1, 2 and 4. Sum 1 becomes 60, 1+2 becomes 16,
                   ' 1+2+4 becomes 8, 0 stays 0, and any other sum becomes 1, which the report
                   ' prints as a contradictory result.
-                  For j = 1 To StereoNum
+                  For j = If(nold = -1, StereoNum + 1, StereoNum) To StereoNum
                      Select Case StereoRes(j)
                         Case 0
                            StereoRes(j) = 0
@@ -606,7 +606,7 @@ Partial Public Class TempPat
 
          ' The Ishihara line appears only when at least one counted answer was marked.
          If IshiMax > 0 Then
-            strT += vbNewLine + "Ishihara: " + Format$(IshiRes, "##") + "/" + Format$(IshiMax, "##") + vbNewLine
+            strT += vbNewLine + "Ishihara: " + Format$(IshiRes, "#0") + "/" + Format$(IshiMax, "##") + vbNewLine
          End If
 
 
