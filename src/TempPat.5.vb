@@ -269,6 +269,9 @@ Partial Public Class TempPat
         Dim iIndexNewExam As Integer = 0
         Dim iCountWrittenExams As Integer
         Dim iIndexRealExam As Integer
+        fsPatFile = Nothing
+        fsTempPatFile = Nothing
+        Try
         fsPatFile = New FileStream(sPatFile, FileMode.Open, FileAccess.Read)
         brIn = New BinaryReader(fsPatFile)
         fsTempPatFile = New FileStream(sTempPatFile, FileMode.Create, FileAccess.Write)
@@ -347,7 +350,7 @@ Partial Public Class TempPat
                     End Select
                 End If
 ExitFalsch:
-                If (iLetztePosSIF + iRecordSize > iFileSize) Then
+                If (iLetztePosSIF + 256 + iRecordSize > iFileSize) Then
                     boolEOFPatFile = True    '? kein Zugriff m?glich
                 End If
                 If (boolEOFPatFile = False) Then
@@ -376,6 +379,10 @@ ExitFalsch:
         fsTempPatFile.Close()
         brIn.Close()
         fsPatFile.Close()
+        Finally
+            If (fsTempPatFile IsNot Nothing) Then fsTempPatFile.Close()
+            If (fsPatFile IsNot Nothing) Then fsPatFile.Close()
+        End Try
 
         Return (iCountWrittenExams)
     End Function
@@ -613,6 +620,9 @@ ExitFalsch:
             End If
 
             'copy all (except one) to temp file
+            fsRead = Nothing
+            fsWrite = Nothing
+            Try
             fsRead = New FileStream(sFileName, FileMode.Open, FileAccess.Read)
             bReader = New BinaryReader(fsRead) '//?ffnen der IOCopy-Datei zum Lesen
 
@@ -653,6 +663,12 @@ ExitFalsch:
             fsWrite.Close()
             bReader.Close()
             fsRead.Close()
+            Catch
+                If (fsWrite IsNot Nothing) Then fsWrite.Close()
+                If (fsRead IsNot Nothing) Then fsRead.Close()
+                IO.File.Delete(sTempFile)
+                Throw
+            End Try
             ' The original is replaced by the temp copy, and its attributes are then reset to
             ' Normal.
             IO.File.Delete(sFileName)
@@ -668,6 +684,8 @@ ExitFalsch:
             If (dDeletedExamDates.Count > 0) Then
                 GLB_AuditLog.ExaminationsDeleted(AuditLog.Status.STATUS_SUCCESS, oProband, dDeletedExamDates)
             End If
+        Else
+            IO.File.Delete(sTempFile)
         End If
     End Sub
 
