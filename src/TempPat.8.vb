@@ -389,7 +389,7 @@ Partial Public Class TempPat
                 End If
                 If b = 0 Then Exit For
             Next i
-            ReDim Preserve bFirstNameTemp(j)
+            ReDim Preserve bFirstNameTemp(j - 1)
 
             Dim bLastNameTemp(30) As Byte
             sFirstName = ""
@@ -403,6 +403,7 @@ Partial Public Class TempPat
                 If b = 0 Then Exit For
 
             Next i
+            ReDim Preserve bLastNameTemp(j - 1)
 
             sourceEncoding = Encoding.GetEncoding(CInt(Main.GLB_Settings.uiGO2xCodepageSource))
             destinationEncoding = Encoding.GetEncoding(CInt(Main.GLB_Settings.uiGO2xCodepageTarget))
