@@ -243,6 +243,7 @@ Partial Public Class TempPat
         sConnString = GLB_Settings.getConnectionString(0)
         myConnection = New OleDbConnection(sConnString)
         myConnection.Open()
+        Try
         ' Den Adapter initialisieren
         MyDataAdapter = New OleDbDataAdapter("SELECT * FROM tblPatient", myConnection)
         cmdBuilder = New OleDbCommandBuilder(MyDataAdapter)
@@ -326,6 +327,7 @@ Partial Public Class TempPat
                 ' when empty.
                 If (Len(sLastName) <> 0) Then DBRow("LastName") = sLastName
                 If (Len(sFirstName) <> 0) Then DBRow("FirstName") = sFirstName
+                DBRow("Sex") = bSex
                 DBRow("DateOfBirth") = dDOB
                 If (Len(sID) <> 0) Then DBRow("ExternalID") = sID
                 DBRow("FileName") = MyArray(i).sFileName
@@ -339,7 +341,9 @@ Partial Public Class TempPat
             End If
         Next
         MyDataAdapter.Update(DS, "tblPatient")
-        myConnection.Close()
+        Finally
+            myConnection.Close()
+        End Try
 
     End Sub
 
