@@ -184,7 +184,7 @@ Public Class frm_BulkImport
                                 ' If a matching row has no file on disk, nothing is merged for
                                 ' this patient.
                                 If (System.IO.File.Exists(m_sPatientFolder & "\" & sPatFileName)) Then
-                                    MergePatFile(sSourcePath + "\" + importPatientList(iPatIndex).FileName, m_sPatientFolder & "\" & sPatFileName, sBmpFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
+                                    MergePatFile(sSourcePath + "\" + importPatientList(iPatIndex).FileName, m_sPatientFolder & "\" & sPatFileName, sBmpFile, GLB_Settings.OcuDB(m_iDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
                                 End If
                             Else
 
@@ -268,7 +268,7 @@ Public Class frm_BulkImport
                                 End If
 
                                 If (System.IO.File.Exists(m_sPatientFolder & "\" & sPatFileName)) Then
-                                    MergePatFile(sSourcePath + "\" + importPatientList(iPatIndex).FileName, m_sPatientFolder & "\" & sPatFileName, sBmpFile, GLB_Settings.OcuDB(GLB_Settings.iUsedDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
+                                    MergePatFile(sSourcePath + "\" + importPatientList(iPatIndex).FileName, m_sPatientFolder & "\" & sPatFileName, sBmpFile, GLB_Settings.OcuDB(m_iDatabaseIndex).sMainBitmapPath, Nothing, True, False, False, False, "", False, False, MergePatAuditLogMode.NoLog)
                                 End If
 
                             End If
@@ -308,7 +308,12 @@ Public Class frm_BulkImport
         End If
     End Sub
     Private Sub Button_Import_Click(sender As Object, e As EventArgs) Handles Button_Import.Click
-        DoImport()
+        Button_Import.Enabled = False
+        Try
+            DoImport()
+        Finally
+            Button_Import.Enabled = True
+        End Try
         ' The dialog returns OK even when DoImport reported an exception.
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
