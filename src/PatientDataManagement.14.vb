@@ -371,7 +371,7 @@ MoveExam_Exit:
                     For i = 0 To DataGridView_Patients.Rows.Count - 1
                         ' The first letter of the last name is upper-cased to match the key
                         ' character.
-                        strEntry = Mid(DataGridView_Patients.Rows(i).Cells("LastName").Value, 1, 1).ToUpper
+                        strEntry = Mid(Convert.ToString(DataGridView_Patients.Rows(i).Cells("LastName").Value), 1, 1).ToUpper
                         If strEntry = strChar Then
                             boolFound = True
                             I2 = i
