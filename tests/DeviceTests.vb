@@ -65,10 +65,10 @@ Public Class DeviceTests
             SetDevice(run, "<Interfaces><HL7inputPath>" & run.FilePath("hl7in") & "</HL7inputPath><HL7outputPath>" & run.FilePath("hl7out") &
                       "</HL7outputPath><HL7enabled>True</HL7enabled></Interfaces>")
             run.Start("Hl7Inbox")
-            Assert.Equal(1, Count(run, "tblPatient"))
+            Assert.Equal(2, Count(run, "tblPatient"))
             Dim replies As String() = Directory.GetFiles(run.FilePath("hl7out"))
-            Assert.Single(replies)
-            Assert.Contains("|ORU^R01|CTRL2|P|2.3|", File.ReadAllText(replies(0)))
+            Assert.Equal(2, replies.Length)
+            Assert.Contains("|ORU^R01|CTRL2|P|2.3|", String.Concat(replies.Select(AddressOf File.ReadAllText)))
         End Using
     End Sub
 

@@ -47,19 +47,22 @@ Partial Public Class Scenarios
     End Sub
 
     ''' <summary>An order message for the receiving application named, dropped into the HL7 inbox.</summary>
-    Private Shared Sub DropHl7(sName As String, sReceiver As String)
+    Private Shared Sub DropHl7(sName As String, sReceiver As String, Optional sPatientName As String = "Order^Olga^")
         IO.File.WriteAllText(IO.Path.Combine("hl7in", sName & ".hl7"), "MSH|^~\&|RIS|CLINIC|PDM|" & sReceiver & "|20240101120000||ORM^O01|CTRL" & sName & "|P|2.3|" & vbCr &
-                             "PID|1||ID88||Order^Olga^||19750606|F|" & vbCr)
+                             "PID|1||ID8" & sName & "||" & sPatientName & "||19750606|F|" & vbCr)
         WaitFor(Function() IO.Directory.GetFiles("hl7in").Length = 0)
     End Sub
 
-    ''' <summary>An order for another application (rejected), then one for this program.</summary>
+    ''' <summary>An order for another application (rejected), then one for this program, and one
+    ''' whose patient has a family name only.</summary>
     Public Shared Sub Hl7Inbox(main As Form)
         Dim m = CType(main, Program)
         DropHl7("1", "OTHER")
         Assert.Equal(0, m.DataGridView_Patients.Rows.Count)
         DropHl7("2", Global.PatientDataManagement.Devices.OEM_VENDORNAME)
         Assert.Equal("Order", m.DataGridView_Patients.SelectedRows(0).Cells("LastName").Value)
+        DropHl7("3", Global.PatientDataManagement.Devices.OEM_VENDORNAME, "Solo")
+        Assert.Equal("Solo", m.DataGridView_Patients.SelectedRows(0).Cells("LastName").Value)
     End Sub
 
     ''' <summary>OK in the Import dialog that :RESTORE and a U12 argument show at the start, once it

@@ -138,12 +138,15 @@ Partial Public Class Scenarios
         Assert.False(File.Exists(sFile))
     End Sub
 
-    ''' <summary>Search mode: the live search while typing, Ctrl+F, F5.</summary>
+    ''' <summary>Search mode: the live search while typing, inverted, Ctrl+F, F5.</summary>
     Public Shared Sub LiveSearch(main As Form)
         Dim m = CType(main, Program)
         m.btn_Search.PerformClick()
         m.ed_LastName.Text = "mu"
         Assert.Equal("Muster", Found(m))
+        Raise(m.CheckBox_InvertResult, "OnClick", EventArgs.Empty)
+        Assert.Equal("Berg,Klein", Found(m))
+        Raise(m.CheckBox_InvertResult, "OnClick", EventArgs.Empty)
         m.ed_LastName.Text = ""
         m.ed_ID.Text = "7"
         Assert.Equal("Berg", Found(m))
