@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Devices and the programs that call this one: J12 to J17.</summary>
+''' <summary>Devices and the programs that call this one.</summary>
 Public Class DeviceTests
 
     ''' <summary>go.xml with device 3 ("Topo") run by the device stand-in in dev/, and more

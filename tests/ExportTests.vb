@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 Imports Xunit
 
-''' <summary>J23 export dialog, e-mail, J24 Minetia export.</summary>
+''' <summary>Export dialog, e-mail, Minetia export.</summary>
 Public Class ExportTests
 
     ''' <summary>

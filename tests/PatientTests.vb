@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Patients and examinations (J4 to J9, J25): each starts from three typed-in patients.</summary>
+''' <summary>Patients and examinations: each starts from three typed-in patients.</summary>
 Public Class PatientTests
 
     ''' <summary>go.xml with these sections.</summary>

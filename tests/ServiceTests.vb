@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Examinations, databases and service functions (J9 to J11).</summary>
+''' <summary>Examinations, databases and service functions.</summary>
 Public Class ServiceTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Settings dialog, go.xml, languages, layout and exit (J2, J3).</summary>
+''' <summary>Settings dialog, go.xml, languages, layout and exit.</summary>
 Public Class SettingsTests
 
     <Fact>

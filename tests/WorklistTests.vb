@@ -4,7 +4,7 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports Xunit
 
-''' <summary>Worklist: J18, against Debian's dcmtk (wlmscpfs as the worklist server, findscu).</summary>
+''' <summary>Worklist, against Debian's dcmtk (wlmscpfs as the worklist server, findscu).</summary>
 Public Class WorklistTests
 
     Private Shared Sub Tool(sFile As String, sArguments As String, Optional sFolder As String = Nothing)
