@@ -551,7 +551,7 @@ Public Class DCMTK_MWL
                 ' The birth date must have at least 8 digits, YYYYMMDD. Characters 1–4, 5–6 and
                 ' 7–8 become year, month and day; records with shorter or invalid dates are not listed.
                 Dim boolDOBValid As Boolean = DateTime.TryParseExact(Strings.Left(sPatientsBirthDate, 8), "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dDOB)
-                If boolDOBValid Then rDataRow("DateOfBirth") = dDOB
+                rDataRow("DateOfBirth") = dDOB
 
                 rDataRow("Sex") = sPatientsSex
 
@@ -572,22 +572,14 @@ Public Class DCMTK_MWL
 
                 If boolDOBValid Then objMWL.Rows.Add(rDataRow)
 
-                ' Only these fields are reset between records. Accession number, requested
-                ' procedure ID, sex, modality, station AE title, start date, description and
-                ' character set carry over into the next record when it does not send them.
-                sSOPInstanceUID = ""
-                sPatientsName = ""
-                sPatientsFirstName = ""
-                sPatientsID = ""
-                sPatientsBirthDate = ""
+            End If
 
-                sStudyInstanceUID = ""
+            ' A record ends at its separator line whether it was listed or not. Only these fields
+            ' are reset between records. Accession number, requested procedure ID, sex, modality,
+            ' station AE title, start date, description and character set carry over into the
+            ' next record when it does not send them.
+            If Strings.Left(ResultStringArray(iElementCounter), 11) = "W: --------" Or Strings.Left(ResultStringArray(iElementCounter), 11) = "I: --------" Then
 
-                sCommandLine = ""
-
-            ElseIf Strings.Left(ResultStringArray(iElementCounter), 11) = "W: --------" Or Strings.Left(ResultStringArray(iElementCounter), 11) = "I: --------" Then
-
-                ' A record that is not listed still ends at its separator line.
                 sSOPInstanceUID = ""
                 sPatientsName = ""
                 sPatientsFirstName = ""
