@@ -326,7 +326,7 @@ Public Class Backup
                 dt = 1
                 ' The inner loop stops at the first list entry whose file name equals the row's
                 ' FileName. Rows with no such entry keep their examination data untouched.
-                Do While dt <= (n1)
+                Do While dt <= (iPatientCount)
                     If aPatientList(dt).FileName = sFileName Then
                         bolFoundPatient = True
                         iExamID = datarow.Item("InternalID")

@@ -1867,7 +1867,7 @@ Public Class Export
         Marshal.WriteByte(MyUSBIO.pWriteBuffer, 0, &H10)
         Marshal.WriteByte(MyUSBIO.pWriteBuffer, 1, &H50)
         Marshal.WriteByte(MyUSBIO.pWriteBuffer, 2, &H2)
-        ucMSB = CInt(iPatID / 256)
+        ucMSB = CInt(iPatID \ 256)
         Marshal.WriteByte(MyUSBIO.pWriteBuffer, 3, ucMSB)
 
         ucMSB = CInt(iPatID And &HFF)
@@ -2805,31 +2805,36 @@ Public Class Export
         Application.DoEvents()
         SerialPort_Export.Open()                             ' Connect to device
 
-        ' Evaluate which selection is done
-        If Not HHU_SyncPCTrans(ucDeviceName, ucLastObj) Then
+        ' A read that times out after the sync ends the export here; the port is still closed.
+        Try
+            ' Evaluate which selection is done
+            If Not HHU_SyncPCTrans(ucDeviceName, ucLastObj) Then
 
-            ' The sync loop exits only on 0xA5, so after success the command is always read.
-            Select Case ucLastObj
-                Case 0, &HA5, &HA6
-                    HHU_ReadCommand(ucValue, iProgress)                 ' read command from device
-            End Select
+                ' The sync loop exits only on 0xA5, so after success the command is always read.
+                Select Case ucLastObj
+                    Case 0, &HA5, &HA6
+                        HHU_ReadCommand(ucValue, iProgress)                 ' read command from device
+                End Select
 
-            ' 0x03 starts the patient transfer and 0x81 does nothing here. Any other value is
-            ' reported as a wrong selection.
-            Select Case ucValue
-                Case &H3
-                    ' transfer patientdata
-                    HHU_TransPatientData(ucDeviceName)
+                ' 0x03 starts the patient transfer and 0x81 does nothing here. Any other value is
+                ' reported as a wrong selection.
+                Select Case ucValue
+                    Case &H3
+                        ' transfer patientdata
+                        HHU_TransPatientData(ucDeviceName)
 
-                Case &H81
-                    ' real time data
+                    Case &H81
+                        ' real time data
 
-                Case Else
+                    Case Else
 
-                    MessageBox.Show(Language.T(3904, "Wrong selection"))
+                        MessageBox.Show(Language.T(3904, "Wrong selection"))
 
-            End Select
-        End If
+                End Select
+            End If
+        Catch ex As Exception
+            PatientDataManagement.ExceptionMessage(ex, "Export to control unit failed", True)
+        End Try
 
         SerialPort_Export.Close()
         OK_Button.Enabled = True
@@ -2853,6 +2858,7 @@ Public Class Export
         Dim iMaxProgress As Integer, iProgress As Integer
         Dim iPatDataFileLen As Integer
         Dim iDeviceDataLen As Integer
+        Dim boolTransferOK As Boolean = True
 
         ' Aktiontyp TransPatientData bearbeiten
         '-------------------------------------------------------------
@@ -2861,8 +2867,8 @@ Public Class Export
 
         iMaxProgress = sPatientfiles.Length    ' Anzahl zu exportierender Patienten
         ' Counts go high byte first. For example, 300 patients are sent as 1 and 44.
-        HHU_TransByte(CByte(iMaxProgress \ 256 And &HFF))     ' Übertrage HighByte
-        HHU_TransByte(CByte(iMaxProgress Mod 256))           ' Übertrage LowByte
+        boolTransferOK = HHU_TransByte(CByte(iMaxProgress \ 256 And &HFF)) And boolTransferOK     ' Übertrage HighByte
+        boolTransferOK = HHU_TransByte(CByte(iMaxProgress Mod 256)) And boolTransferOK           ' Übertrage LowByte
 
         ToolStripStatusLabel_Export.Text = Language.T(3932, "Exporting")
 
@@ -2910,10 +2916,10 @@ Public Class Export
                 subStrm.Close()
 
                 ' Übertrage Anzahl der Vorsätze für ein Device
-                HHU_TransByte(CByte(iDeviceDataLen \ 256 And &HFF))    ' Übertrage HighByte
+                boolTransferOK = HHU_TransByte(CByte(iDeviceDataLen \ 256 And &HFF)) And boolTransferOK    ' Übertrage HighByte
                 ' The unit count for this device goes out before the patient record.
-                HHU_TransByte(CByte(iDeviceDataLen Mod 256))           ' Übertrage LowByte
-                HHU_TransPatSet(bBufferHeader)
+                boolTransferOK = HHU_TransByte(CByte(iDeviceDataLen Mod 256)) And boolTransferOK           ' Übertrage LowByte
+                boolTransferOK = HHU_TransPatSet(bBufferHeader) And boolTransferOK
 
                 ' Second pass: resends the matching blocks unit by unit and skips the others by
                 ' their length.
@@ -2933,7 +2939,7 @@ Public Class Export
                     bBuf = bBufferPat(6)
                     length = (bBuf - 1) * 256
                     If bBufferPat(9) = bDeviceID Then
-                        HHU_TransSet(bBufferPat)
+                        boolTransferOK = HHU_TransSet(bBufferPat) And boolTransferOK
                         ' The first unit has already been sent, so only byte 6 - 1 further units
                         ' follow.
                         bBuf = bBuf - 1
@@ -2941,7 +2947,7 @@ Public Class Export
                             bBufferPat = binreader.ReadBytes(256)
                             iPatDataFileLen = iPatDataFileLen - 256
                             bBuf = bBuf - 1
-                            HHU_TransSet(bBufferPat)
+                            boolTransferOK = HHU_TransSet(bBufferPat) And boolTransferOK
                         Loop
 
                     Else
@@ -2958,10 +2964,15 @@ Public Class Export
 
             ToolStripProgressBar_Export.Value = iProgress
             Application.DoEvents()
+            ' A byte the device did not echo ends the transfer after this patient.
+            If Not boolTransferOK Then Exit For
         Next
 
         ToolStripStatusLabel_Export.Text = ""
         ToolStripProgressBar_Export.Value = 0
+        If Not boolTransferOK Then
+            MessageBox.Show(Language.T(3937, "Some examinations could not be transferred."), Language.T(3421, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
 
     End Sub
 
@@ -3110,8 +3121,9 @@ Weiter:
 
         ' Übertraege Buffer
         For i = 0 To 127
-            ' All 128 bytes are sent, even when a byte's echo does not match.
-            HHU_TransByte(bBuffer(i))  ' ACK
+            ' All 128 bytes are sent, even when a byte's echo does not match; a mismatch makes
+            ' the result False.
+            If Not HHU_TransByte(bBuffer(i)) Then bOK = False ' ACK
         Next ' FOR
 
         Return bOK

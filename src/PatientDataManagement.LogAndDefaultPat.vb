@@ -115,8 +115,8 @@ Partial Public Class PatientDataManagement
                 intDOB = Val(Mid(sELine, 5, 2))
                 If intDOB > 0 Then GLB_DefaultPat.dDOB = GLB_DefaultPat.dDOB.AddYears(intDOB - 1)
                 ' A two-digit year first becomes year n plus 1800. A "00" or missing year skips
-                ' the first add and gives 1801.
-                GLB_DefaultPat.dDOB = GLB_DefaultPat.dDOB.AddYears(1800)
+                ' the first add, so one year less is added and it gives 1800.
+                GLB_DefaultPat.dDOB = GLB_DefaultPat.dDOB.AddYears(If(intDOB > 0, 1800, 1799))
                 'eingabe aufforderung für Jahrhundert anfügen, anschließend inneralter prüfen.
                 boolCorrectDateOfBirth = True
             End If

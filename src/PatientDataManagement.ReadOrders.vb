@@ -47,10 +47,10 @@ Partial Public Class PatientDataManagement
                     Select Case HL7Parts(8)
                         'Aktion = Get Worklist
                         Case "ORM^O01"
-                            If HL7Parts(5) = "OCULUS" Then
-                                'HL7Parts(4) = Sending Facility = $Image Center Code
-                                'HL7Parts(5) = Receiving Application = OCULUS
-                                'HL7Parts(6) = Receiving Facility = $Facility
+                            If HL7Parts(4) = "OCULUS" Then
+                                'HL7Parts(3) = Sending Facility = $Image Center Code
+                                'HL7Parts(4) = Receiving Application = OCULUS
+                                'HL7Parts(5) = Receiving Facility = $Facility
                                 found = False
                                 'Find patient info 
                                 Do

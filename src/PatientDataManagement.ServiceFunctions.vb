@@ -215,6 +215,14 @@ Partial Public Class PatientDataManagement
 
                         System.IO.File.Delete(strFile)
 
+                        ' A later pair that starts with the dropped record takes the kept one
+                        ' instead, so a chain of three is merged into one record.
+                        For j = i + 1 To index
+                            If InternalID(j, 1) = Q_InternalID Then
+                                Double_(j, 1) = If(InternalID(i, 1) = Q_InternalIDDouble, Double_(i, 1), Double_(i, 2))
+                                InternalID(j, 1) = Q_InternalIDDouble
+                            End If
+                        Next
                     End If
                 Next i
 

@@ -150,7 +150,7 @@ Partial Public Class TempPat
                 iIdxToSave = 0
                 For j = 1 To iSourceCount
                     If TargetExam(i).dDate = SourceExam(j).dDate And TargetExam(i).iDateIndex = SourceExam(j).iDateIndex And TargetExam(i).bDeviceNumber = SourceExam(j).bDeviceNumber Then
-                        If SourceExam(j).bHasChanged Then
+                        If SourceExam(j).bHasChanged AndAlso (iExamNr Is Nothing OrElse Array.IndexOf(iExamNr, SourceExam(j).iIndex) >= 0) Then
                             iIdxToSave = j
                         Else
                             SourceExam(j).bSaved = True
@@ -272,7 +272,7 @@ Partial Public Class TempPat
                                         sBMPSourceFilename = SourceExam(i).sBMPFileWithOriginalPath
 
                                         If Not File.Exists(sBMPSourceFilename) Then
-                                            sBMPSourceFilename = sSourceBMPPath + SourceExam(i).sBMPFileWithOriginalPath
+                                            sBMPSourceFilename = sSourceBMPPath + SourceExam(i).sBMPFile
                                         End If
 
                                         If bSourceExamExists Then
@@ -360,11 +360,7 @@ Merge:
                                         If boolCheckOriginalBitmapPath Then
                                             newPath = sTargetBMPPath & SourceExam(i).sBMPFile
                                             ' Set pointer to path and set length
-                                            For iPos = 1 To Len(newPath)
-                                                bSourceBuffer(SourceExam(i).iPointer + 31 + iPos) = Asc(Mid(newPath, iPos, 1))
-                                            Next
-
-                                            bSourceBuffer(SourceExam(i).iPointer + 31) = Len(newPath) 'Länge der Pfadangabe
+                                            PatchBMPPointer(bSourceBuffer, SourceExam(i).iPointer, newPath)
                                             If boolIncludeBitmaps AndAlso File.Exists(SourceExam(i).sBMPFileWithOriginalPath) Then
                                                 Dim temp As Object
 
@@ -372,7 +368,7 @@ Merge:
                                                     temp = sAddExportPath & "\TOPO.BMP\test.bmp"
                                                     File.Copy(SourceExam(i).sBMPFileWithOriginalPath, newPath)
                                                 End If
-                                                File.Copy(SourceExam(i).sBMPFileWithOriginalPath, newPath)
+                                                File.Copy(SourceExam(i).sBMPFileWithOriginalPath, newPath, True)
                                                 If patchPatientHeaderInBinary Then
                                                     PatchBitmapFile(SourceExam(i).bDeviceNumber, bTargetBuffer, newPath)
                                                 End If

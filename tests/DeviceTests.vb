@@ -81,10 +81,11 @@ Public Class DeviceTests
     End Sub
 
     ''' <summary>default.pat for Default, Dora beside the exe, a start, and the answer in return.pat.</summary>
-    Private Shared Function DefaultPat(run As ProgramRun, iDevice As Integer, Optional sCommand As String = "", Optional sArgs As String = "") As String
-        File.WriteAllText(run.FilePath("default.pat"), String.Join(vbCrLf, {"Default", "Dora", "05061955", "ID55", iDevice.ToString, "", "", "", "", "", "", "F", "", sCommand, sArgs}) & vbCrLf)
+    Private Shared Function DefaultPat(run As ProgramRun, iDevice As Integer, Optional sCommand As String = "", Optional sArgs As String = "",
+                                       Optional sDOB As String = "05061955", Optional sScenario As String = "Nothing_") As String
+        File.WriteAllText(run.FilePath("default.pat"), String.Join(vbCrLf, {"Default", "Dora", sDOB, "ID55", iDevice.ToString, "", "", "", "", "", "", "F", "", sCommand, sArgs}) & vbCrLf)
         File.Delete(run.FilePath("return.pat"))
-        RunEndingInLoad(run, "Nothing_")
+        RunEndingInLoad(run, sScenario)
         Assert.False(File.Exists(run.FilePath("default.pat")))
         Return File.ReadAllText(run.FilePath("return.pat"))
     End Function
@@ -104,6 +105,8 @@ Public Class DeviceTests
             Assert.Contains("Result[DELETE_EXAMS]=OK; 1 EXAMS DELETED", DefaultPat(run, 3, "DELETE_EXAMS", sSlot))
             Assert.Contains("Result[DELETE_PAT]=OK", DefaultPat(run, 3, "DELETE_PAT"))
             Assert.Equal(0, Count(run, "tblPatient"))
+            ' A two-digit year 00 is proposed as 2000, and the proposal is taken.
+            Assert.StartsWith("Lastname=Default, Firstname=Dora, ID=ID55, DOB=15.06.2000", DefaultPat(run, 3, sDOB:="150600", sScenario:="ProposedCentury"))
         End Using
     End Sub
 

@@ -77,14 +77,15 @@ Public Class ExportTests
         Using run As New ProgramRun
             MakePatientWithExam(run, bitmap)
             Dim sUnit As String = run.FilePath("unit.txt")
-            File.WriteAllLines(sUnit, {"P;4;Kurz;Karl;1955-04-03"})
+            File.WriteAllLines(sUnit, {"P;383;Kurz;Karl;1955-04-03"})
             PatientTests.WriteSettings(run, "<Communication><SerialPort>USB PARK</SerialPort></Communication>")
             run.Variables("PDM_USBUNIT") = sUnit
             run.Start("ExportToUnit")
-            ' Sent again, the patient and its examination are found on the unit and not added twice.
+            ' Sent again, the patient and its examination are found on the unit and not added twice,
+            ' also where the low byte of its number is 128 or more.
             run.Start("ExportToUnit")
             Assert.Equal("", run.Messages())
-            Assert.Equal({"P;4;Kurz;Karl;1955-04-03", "P;5;Muster;Max;1961-02-03", "E;2024-03-14 10:20:30;1;1"}, File.ReadAllLines(sUnit))
+            Assert.Equal({"P;383;Kurz;Karl;1955-04-03", "P;384;Muster;Max;1961-02-03", "E;2024-03-14 10:20:30;1;1"}, File.ReadAllLines(sUnit))
         End Using
     End Sub
 

@@ -121,6 +121,16 @@ Public Class ImportTests
                 run2.Start("BackupRestore")
                 Assert.Equal("3", Sql(run2, "SELECT COUNT(*) FROM tblExamination"))
             End Using
+            ' The first patient that the folder lists is in the database with its file gone, so the
+            ' restore skips it; the examinations of the one listed after it are still entered.
+            Using run2 As New ProgramRun
+                Dim sListed As String() = New DirectoryInfo(run.FilePath("SAVE/TOPO.DAT")).GetFiles().Select(Function(f) f.Name).ToArray()
+                File.Copy(run.FilePath("catalog.mdb"), run2.FilePath("catalog.mdb"))
+                Sql(run2, "DELETE FROM tblPatient WHERE FileName = '" & sListed(1) & "'")
+                WriteSettings(run2, DataSettings(run2).Concat({"ImportExport/ImportExportFolder", run.FilePath("SAVE")}).ToArray())
+                run2.Start("BackupRestore")
+                Assert.Equal(If(sListed(1).StartsWith("ADLER"), "2", "1"), Sql(run2, "SELECT COUNT(*) FROM tblExamination"))
+            End Using
         End Using
     End Sub
 

@@ -46,9 +46,10 @@ Partial Public Class Scenarios
         Assert.False(m.Panel_StartDevice.Visible)
     End Sub
 
-    ''' <summary>An order message for the receiving application named, dropped into the HL7 inbox.</summary>
+    ''' <summary>An order message for the receiving application named (MSH-5) at the ward's
+    ''' facility (MSH-6), dropped into the HL7 inbox.</summary>
     Private Shared Sub DropHl7(sName As String, sReceiver As String, Optional sPatientName As String = "Order^Olga^")
-        IO.File.WriteAllText(IO.Path.Combine("hl7in", sName & ".hl7"), "MSH|^~\&|RIS|CLINIC|PDM|" & sReceiver & "|20240101120000||ORM^O01|CTRL" & sName & "|P|2.3|" & vbCr &
+        IO.File.WriteAllText(IO.Path.Combine("hl7in", sName & ".hl7"), "MSH|^~\&|RIS|CLINIC|" & sReceiver & "|WARD|20240101120000||ORM^O01|CTRL" & sName & "|P|2.3|" & vbCr &
                              "PID|1||ID8" & sName & "||" & sPatientName & "||19750606|F|" & vbCr)
         WaitFor(Function() IO.Directory.GetFiles("hl7in").Length = 0)
     End Sub
@@ -79,6 +80,14 @@ Partial Public Class Scenarios
     End Sub
 
     Public Shared Sub ImportOnStart(main As Form)
+    End Sub
+
+    ''' <summary>OK on the birth date that the start proposes for a default.pat year without its century.</summary>
+    Public Shared Sub ProposedCentury_Before()
+        Launcher.OnDialog = Sub(f) f.AcceptButton.PerformClick()
+    End Sub
+
+    Public Shared Sub ProposedCentury(main As Form)
     End Sub
 
     ''' <summary>A GDT order (record 6302, version 2.10) asking to start device 3.</summary>

@@ -203,7 +203,11 @@ Partial Public Class Scenarios
         Dim m = CType(main, Program)
         TypePatient(m, "Muster", "Max", "03.03.1961", "ID43")
         TypePatient(m, "Klein", "Otto", "01.01.1950", "K1")
-        Assert.Equal("Berg,Klein,Klein,Muster,Muster", Names(m.DataGridView_Patients))
+        ' Three Wolfs: the middle one, without an ID, goes into the first, which then meets the last.
+        TypePatient(m, "Wolf", "Zoe", "02.02.1960", "L1")
+        TypePatient(m, "Wolf", "Zoe", "02.02.1960", "")
+        TypePatient(m, "Wolf", "Zoe", "02.02.1960", "L2")
+        Assert.Equal("Berg,Klein,Klein,Muster,Muster,Wolf,Wolf,Wolf", Names(m.DataGridView_Patients))
         Unlock(m)
         Dim sOffered As String = ""
         Launcher.OnDialog = Sub(f)
@@ -215,19 +219,21 @@ Partial Public Class Scenarios
         Pump(500)
         Assert.Contains("ID42", sOffered)
         Assert.Contains("ID43", sOffered)
+        Assert.Contains("L1|", sOffered)
+        Assert.Contains("L2;", sOffered)
         ' Klein without an ID goes into Klein with one unasked.
         Assert.DoesNotContain("Klein", sOffered)
-        Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
+        Assert.Equal("Berg,Klein,Muster,Wolf", Names(m.DataGridView_Patients))
         ' The chosen record (RadioButton1, checked) is kept, though both IDs have the same length.
         Dim sKept = m.DataGridView_Patients.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("LastName").Value) = "Muster").Cells("ExternalID").Value
         Assert.EndsWith(", " & sKept, sOffered.Split("|"c)(0))
         Launcher.OnDialog = Nothing
         Key(m.DataGridView_Patients, Keys.F10)
         Pump(1000)
-        Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
+        Assert.Equal("Berg,Klein,Muster,Wolf", Names(m.DataGridView_Patients))
         Key(m.DataGridView_Patients, Keys.F10 Or Keys.Shift)
         Pump(1000)
-        Assert.Equal("Berg,Klein,Muster", Names(m.DataGridView_Patients))
+        Assert.Equal("Berg,Klein,Muster,Wolf", Names(m.DataGridView_Patients))
         SelectPatient(m, "Muster")
         Assert.Equal(2, m.DataGridView_ExaminationList.Rows.Count)
     End Sub
