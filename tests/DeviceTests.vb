@@ -38,6 +38,17 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
+    Public Sub AutoExportTakesTheNewExaminationWithItsPicture()
+        Using run As New ProgramRun
+            SetDevice(run, "<ImportExport><AutoExportEnabled>True</AutoExportEnabled><AutoExportFolder>" & run.FilePath("auto") & "</AutoExportFolder></ImportExport>")
+            File.WriteAllText(run.FilePath("go.xml"), File.ReadAllText(run.FilePath("go.xml")).Replace("DEVICE=3", "DEVICE=24"))
+            run.Start("StartDeviceOnce")
+            Assert.Single(Directory.GetFiles(run.FilePath("auto/TOPO.BMP")))
+            Assert.Equal(1024 + 256, New FileInfo(Directory.GetFiles(run.FilePath("auto/TOPO.DAT")).Single()).Length)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CallAllStopsAfterThePatientRunningWhenQuitIsPressed()
         Using run As New ProgramRun
             SetDevice(run)

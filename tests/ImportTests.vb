@@ -28,6 +28,15 @@ Public Class ImportTests
             Assert.Equal("3", Sql(run, "SELECT COUNT(*) FROM tblPatient"))
             Assert.Equal("3", Sql(run, "SELECT COUNT(*) FROM tblExamination e JOIN tblPatient p ON e.InternalID = p.InternalID WHERE p.LastName = 'Adler'"))
             Assert.Empty(Directory.GetFiles(run.FilePath("SOURCE/TOPO.DAT")))
+
+            ' Third import: Adler's new fourth examination alone; the first, changed in the source but
+            ' not chosen, stays as it was.
+            WritePatient(Path.Combine(sSource, "TOPO.DAT"), "AAAAAAAA.A61", "Adler", "Anna", #3/2/1961#, 4, "X2")
+            Dim bytes As Byte() = File.ReadAllBytes(run.FilePath("SOURCE/TOPO.DAT/AAAAAAAA.A61"))
+            bytes(1024 + 7) = 1
+            File.WriteAllBytes(run.FilePath("SOURCE/TOPO.DAT/AAAAAAAA.A61"), bytes)
+            run.Start("ImportOneExam")
+            Assert.Equal("4", Sql(run, "SELECT COUNT(*) FROM tblExamination e JOIN tblPatient p ON e.InternalID = p.InternalID WHERE p.LastName = 'Adler'"))
         End Using
     End Sub
 

@@ -31,6 +31,14 @@ Partial Public Class Scenarios
         WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 3 AndAlso m.Enabled)
     End Sub
 
+    ''' <summary>The device button for a new patient, until its examination is listed.</summary>
+    Public Shared Sub StartDeviceOnce(main As Form)
+        Dim m = CType(main, Program)
+        TypePatient(m, "Muster", "Max", "02.03.1961", "ID42")
+        m.btn_Device1.PerformClick()
+        WaitFor(Function() m.DataGridView_ExaminationList.Rows.Count = 1 AndAlso m.Enabled)
+    End Sub
+
     ''' <summary>F11 on two patients, the quit button pressed as soon as it shows.</summary>
     Public Shared Sub CallAllCancelled(main As Form)
         Dim m = CType(main, Program)

@@ -92,6 +92,19 @@ Partial Public Class Scenarios
         Assert.Equal(3, m.DataGridView_Patients.Rows.Count)
     End Sub
 
+    ''' <summary>The one patient listed, its fourth examination alone chosen, imported with Ignore ID.</summary>
+    Public Shared Sub ImportOneExam(main As Form)
+        Dim m = CType(main, Program)
+        OnImport(Sub(imp)
+                     imp.DataGridView_Examinations.ClearSelection()
+                     imp.DataGridView_Examinations.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Cells("Index").Value) = 4).Selected = True
+                     imp.CheckBox_IgnoreID.Checked = True
+                     imp.OK_Button.PerformClick()
+                 End Sub)
+        m.btn_Import.PerformClick()
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>The U12 source: the file the dialog is given is unpacked, listed and imported.</summary>
     Public Shared Sub ImportU12(main As Form)
         ImportFile(main, Path.GetFullPath("SOURCE.U12"))

@@ -4,8 +4,8 @@
 ' with or without quotes, or, when they were too long, the same text in arglist.txt in its
 ' working folder. Like a device, it adds one new examination for its device number, dated now,
 ' to temp_pat.dat in the data folder (the first argument naming a folder that holds one), in the
-' record layout TempPat.GetExaminationInfo reads, writes its arguments to args.txt there (one a
-' line), and exits. Its device number is the argument
+' record layout TempPat.GetExaminationInfo reads (device 24 with its picture), writes its
+' arguments to args.txt there (one a line), and exits. Its device number is the argument
 ' DEVICE=n (a device's CommandlineParameter in go.xml), else the first number on the second line
 ' of GO_CALL.NFO (the enabled devices).
 ' Exit code 0 when the examination was added, 1 when there was no temp_pat.dat.
@@ -49,6 +49,14 @@ Module Device
         record(28) = CByte(dNow.Hour)
         record(29) = CByte(dNow.Minute)
         record(30) = CByte(dNow.Second)
+        ' Device 24 also saves a picture, as devices with pictures do: <hhmmss>00.BMP in the bitmap
+        ' folder (the third argument), its name at 62..73 of the record, format byte 89 = 2.
+        If iDevice = 24 Then
+            Dim sPicture As String = dNow.ToString("HHmmss") & "00.BMP"
+            File.WriteAllBytes(Path.Combine(args(2).Replace("\"c, Path.DirectorySeparatorChar), sPicture), New Byte(63) {})
+            Text.Encoding.ASCII.GetBytes(sPicture).CopyTo(record, 62)
+            record(89) = 2
+        End If
         Using fs As New FileStream(sTempPat, FileMode.Append, FileAccess.Write)
             fs.Write(record, 0, record.Length)
         End Using
