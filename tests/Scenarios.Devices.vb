@@ -78,7 +78,9 @@ Partial Public Class Scenarios
     ''' lists the patients (it is shown while it still reads them).</summary>
     Public Shared Sub ImportOnStart_Before()
         Launcher.OnDialog = Sub(f)
-                                Dim import = CType(f, Global.PatientDataManagement.Import)
+                                ' The first start's notice (FirstStart) can show beside it.
+                                Dim import = TryCast(f, Global.PatientDataManagement.Import)
+                                If import Is Nothing Then Exit Sub
                                 Dim ok As New Timer With {.Interval = 100}
                                 AddHandler ok.Tick, Sub()
                                                         If import.DataGridView_PatientList.Rows.Count > 0 Then ok.Stop() : import.OK_Button.PerformClick()
