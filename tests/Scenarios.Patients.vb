@@ -38,6 +38,11 @@ Partial Public Class Scenarios
 
     ''' <summary>Selects the patient as a click in the list does and waits for the examination list.</summary>
     Private Shared Function SelectPatient(m As Program, sLast As String) As String
+        ' While a new patient is typed the list narrows to it (Timer_Search); where that search
+        ' ran, "All times" lists every patient again.
+        If Not m.DataGridView_Patients.Rows.Cast(Of DataGridViewRow).Any(Function(r) CStr(r.Cells("LastName").Value) = sLast) Then
+            Raise(m.RadioButton_ExamFilterAll, "OnClick", EventArgs.Empty)
+        End If
         m.DataGridView_Patients.ClearSelection()
         For Each r As DataGridViewRow In m.DataGridView_Patients.Rows
             If CStr(r.Cells("LastName").Value) = sLast Then
