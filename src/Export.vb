@@ -2805,7 +2805,7 @@ Public Class Export
         Application.DoEvents()
         SerialPort_Export.Open()                             ' Connect to device
 
-        ' A read that times out after the sync ends the export here; the port is still closed.
+        ' A read that times out after the sync ends the export here, and the port is closed below.
         Try
             ' Evaluate which selection is done
             If Not HHU_SyncPCTrans(ucDeviceName, ucLastObj) Then
