@@ -194,7 +194,7 @@ Partial Public Class TempPat
         Dim sQueryInfoMessage As String = "sSourceFile=""" & sSourceFile & """"
         Dim iError As Integer
         Dim newPath As String
-        Dim i, iPos As Integer
+        Dim i As Integer
         sQueryInfoMessage &= ", iSourceCount=" & iSourceCount
         For i = 1 To iSourceCount
             sQueryInfoMessage &= ", SourceExam(" & i & ").bHasChanged=" & SourceExam(i).bHasChanged & ", SourceExam(i).sBMPFile" & SourceExam(i).sBMPFile
